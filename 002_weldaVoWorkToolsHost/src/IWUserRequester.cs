@@ -1,0 +1,10 @@
+namespace weldaVo.Work.Tools.Host
+{
+    public interface IWUserRequester
+    {
+        /// <summary>
+        /// Returns the identifier of the user currently signed in.
+        /// </summary>
+        string GetLoginUserId();
+    }
+}
