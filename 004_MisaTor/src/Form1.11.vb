@@ -254,7 +254,7 @@ Partial Public Class Form1
                                 ' Closes the batch's list in the report once at least one document
                                 ' was iterated.
                                 If docs > 0 Then
-                                    WriteReportRow(reportfilename, AllowedLevelValues.Value4, "</OL>")
+                                    WriteReportRow(reportfilename, AllowedLevelValues.Value4, "</OL>", "")
                                 End If
                             Else
                                 autoprocessnext = False

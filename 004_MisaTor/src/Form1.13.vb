@@ -15,7 +15,6 @@ Imports Microsoft.WindowsAPICodePack.Dialogs
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-	Public Const SOFTWARE_REG_ENTRY = "Software\IXRIRIX Logic\MisaTor\"
 	Private Sub TrafficOptimisation(response As HttpWebResponse)
 			If chkDebug.Checked Then
 				' This line passes True, so it is logged whenever debug is on, while the header

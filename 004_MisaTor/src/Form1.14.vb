@@ -270,7 +270,7 @@ Partial Public Class Form1
         Close()
     End Sub
 
-    Private Sub rbTrusted_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rbTrusted_CheckedChanged(sender As Object, e As EventArgs) Handles rbOAuth.CheckedChanged
         LoginOptions()
     End Sub
     Private Sub LoginOptions()

@@ -280,7 +280,7 @@ Partial Public Class Form1
         SearchUsers(cbAuthor.Text)
     End Sub
 
-    Private Sub Form1_Resize(sender As Object, e As EventArgs)
+    Private Sub Form1_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         ' Stretches the first column to the control width. The checks avoid indexing an empty
         ' column collection.
         If lvProgress.Columns.Count > 0 Then
@@ -396,7 +396,7 @@ Partial Public Class Form1
         Logout()
     End Sub
 
-    Private Sub Form1_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub Form1_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         Dim refreshtokens As String = ""
         Dim useridtokens As String = ""
 

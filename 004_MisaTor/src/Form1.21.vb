@@ -13,7 +13,7 @@ Imports Newtonsoft.Json
 Partial Public Class Form1
     Inherits Form
 
-    Private Function CheckForVariablesInFolderPath(sFolderPath As String, ws) As String
+    Private Function CheckForVariablesInFolderPath(sFolderPath As String, ws As Object) As String
         Dim sNewFolderPath As String = sFolderPath
 
         For Each fv As List(Of String) In ListOfFolderVariables
@@ -110,7 +110,7 @@ Partial Public Class Form1
             WriteException(ex.Message, e)
         End Try
     End Sub
-    Private Function CSVImportDoc(importfullpath As String, parentfolder, folderpath As String, importfilename As String, ByVal newdocprofile As Dictionary(Of String, String),
+    Private Function CSVImportDoc(importfullpath As String, parentfolder As Object, folderpath As String, importfilename As String, ByVal newdocprofile As Dictionary(Of String, String),
                            versionimporttype As Integer, docnum As Integer, version As Integer)
 
 

@@ -12,10 +12,6 @@ Partial Public Class Form1
 
     'Zip File
 
-    ''' <summary>
-    ''' The open archive shared by FillTreeView and ShowZipFiles.
-    ''' </summary>
-    Private Property Archive As IArchive
 
     'Unzip to folder
     Private Sub ImportFromZIPToolStripMenuItem_Click(sender As Object, e As EventArgs)

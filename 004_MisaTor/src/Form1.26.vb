@@ -257,13 +257,13 @@ Partial Public Class Form1
         ImportFromPST(selectednode, True)
     End Sub
 
-    Private Sub tsmiExportToSyseroCloud_Click(sender As Object, e As EventArgs)
+    Private Sub tsmiExportToSyseroCloud_Click(sender As Object, e As EventArgs) Handles tsmiExportToSyseroCloud.Click
         ' With no URL configured, the click does nothing; export and import both open the same
         ' page.
         If syserocloudurl <> "" Then LaunchBrowser(syserocloudurl)
     End Sub
 
-    Private Sub tsmiImportFromSyseroCloud_Click(sender As Object, e As EventArgs)
+    Private Sub tsmiImportFromSyseroCloud_Click(sender As Object, e As EventArgs) Handles tsmiImportFromSyseroCloud.Click
         If syserocloudurl <> "" Then LaunchBrowser(syserocloudurl)
     End Sub
 

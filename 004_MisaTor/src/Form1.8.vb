@@ -85,6 +85,10 @@ Partial Public Class Form1
         End Try
     End Function
 
+    Private Function GetFolderPath(folderid As String) As String
+        Return GetFolderPath(folderid.Split("!")(0), folderid)
+    End Function
+
     Private Function GetFolderPath(db As String, folderid As String) As String
 
         Dim folders As String = ""
