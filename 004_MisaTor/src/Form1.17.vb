@@ -430,7 +430,6 @@ Partial Public Class Form1
         cancelCalculation = True
         If Not calculationThread Is Nothing AndAlso calculationThread.IsAlive Then calculationThread.Join(1000)
 
-        MyBase.OnFormClosing(e)
 
     End Sub
 
