@@ -15,8 +15,18 @@ Partial Public Class Form1
         Throw New NotImplementedException()
     End Sub
 
+    ''' <summary>
+    ''' Puts a CSV row's values into the %csv1..%csv4 placeholders of value; hasCSV is set when one
+    ''' was found.
+    ''' </summary>
     Private Function GetCSVString(value As String, row() As String, ByRef hasCSV As Boolean) As String
-        Throw New NotImplementedException()
+        For i As Integer = 4 To 1 Step -1
+            If value.Contains("%csv" & i) Then
+                hasCSV = True
+                value = value.Replace("%csv" & i, If(i <= row.Length, row(i - 1), ""))
+            End If
+        Next
+        Return value
     End Function
 
 End Class
