@@ -49,7 +49,7 @@ namespace weldaVo.Work.Tools.Host
             using (var reader = new StreamReader(request.GetResponse().GetResponseStream(), Encoding.UTF8))
             {
                 var answer = new JavaScriptSerializer().Deserialize<Dictionary<string, object>>(reader.ReadToEnd());
-                foreach (Dictionary<string, object> item in (System.Collections.ArrayList)answer["data"])
+                foreach (Dictionary<string, object> item in (System.Collections.IEnumerable)answer["data"])
                     yield return new WObject(item);
             }
         }

@@ -507,7 +507,7 @@ Partial Public Class Form1
             Dim reader As New StreamReader(response.GetResponseStream(), Encoding.UTF8)
             ' jsonstring is reused here to hold the response body.
             jsonstring = reader.ReadToEnd()
-            Dim jsresult As Object = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring)
+            Dim jsresult As Object = New JavaScriptSerializer().DeserializeObject(jsonstring)
 
             ' The expiry moves forward only after a successful response, so every successful call
             ' extends the token's lifetime by token_expires_seconds.
