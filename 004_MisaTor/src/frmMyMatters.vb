@@ -30,10 +30,13 @@ Public Class frmMyMatters
 
     Private Sub frmMyMatters_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         lblWorkspace.Text = "Add " & wsname & " to:"
+        lbCategories.Items.Add(New KeyValuePair(Of String, String)("My Matters", ""))
         Dim result = Main.RestCall("/libraries/" & libraryid & "/users/" & userid & "/my-matters/children", "GET")
         If result IsNot Nothing AndAlso result.containskey("data") Then
             For Each category In result("data")
-                lbCategories.Items.Add(New KeyValuePair(Of String, String)(category("name"), category("id")))
+                If category("wstype") = "folder" AndAlso category("folder_type") = "category" Then
+                    lbCategories.Items.Add(New KeyValuePair(Of String, String)(category("name"), category("id")))
+                End If
             Next
         End If
         If lbCategories.Items.Count > 0 Then lbCategories.SelectedIndex = 0
@@ -42,7 +45,7 @@ Public Class frmMyMatters
     Private Sub btnAdd_Click(sender As Object, e As EventArgs) Handles btnAdd.Click
         If lbCategories.SelectedItem Is Nothing Then Exit Sub
         Dim category As KeyValuePair(Of String, String) = lbCategories.SelectedItem
-        Dim result = Main.RestCall("/libraries/" & libraryid & "/users/" & userid & "/my-matters/categories/" & category.Value & "/children", "POST",
+        Dim result = Main.RestCall("/libraries/" & libraryid & "/users/" & userid & "/my-matters/" & If(category.Value = "", "", "categories/" & category.Value & "/") & "children", "POST",
                                    New Web.Script.Serialization.JavaScriptSerializer().Serialize(New Dictionary(Of String, String) From {{"id", wsid}}))
         If result Is Nothing Then
             MessageBox.Show("Unable to add " & wsname & " to My Matters")

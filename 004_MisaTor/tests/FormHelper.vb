@@ -46,6 +46,9 @@ Public Module FormHelper
             Messages.Add(box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box))
             box.DialogResult = Answer
         Next
+        For Each picker In Application.OpenForms.OfType(Of MisaTor.frmMyMatters)().ToList()
+            Control(picker, "btnAdd").PerformClick()
+        Next
     End Sub
 
     Public Function Field(form As Object, name As String) As Object

@@ -15,7 +15,12 @@ Public Class LoginTests
         Assert.Contains("Recent Matters/Beta Corp - Litigation", tree)
         Assert.Contains("My Favorites/Correspondence", tree)
         Assert.False(CType(Control(form, "chkSupervisedImport"), CheckBox).Enabled)
+        Assert.Contains("jdoe@", Field(form, "syserocloudurl"))
         form.Close()
+        ' Closing the window keeps the server history.
+        Using key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(SettingsKey)
+            Assert.Contains(ServerUrl, key.GetValue("ServerURLHistory"))
+        End Using
     End Sub
 
     <Fact>
