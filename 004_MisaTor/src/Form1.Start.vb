@@ -92,6 +92,11 @@ Partial Public Class Form1
         timeout = CInt(txtTimeout.Text)
         LoadReportSettings()
 
+        ' Login asks to reconnect unless the status shows no connection (red).
+        tsslServer.Text = "Not connected"
+        tsslServer.ForeColor = Color.Red
+        tsslUser.Text = ""
+
         clientdomain = GetDomainFromUserUPN()
         tsslVersion.Text = "Version " & Application.ProductVersion
 
