@@ -98,6 +98,13 @@ class Store
     static string DocId(JsonObject d) => $"{S(d, "database")}!{L(d["document_number"])}.{L(d["version"])}";
     static string Ascii(string s) => Regex.Replace(s, "[^\\x20-\\x7e]|\"", "_");
 
+    bool Under(string id, string top)
+    {
+        for (var x = Container(id); x != null; x = Container(S(x, "parent_id")))
+            if (Eq(S(x, "id"), top)) return true;
+        return false;
+    }
+
     string WsOf(JsonObject c)
     {
         for (var x = c; x != null; x = Container(S(x, "parent_id")))
@@ -146,7 +153,8 @@ class Store
     JsonObject ClassOut(JsonObject c) { var o = c.DeepClone().AsObject(); o.Remove("subclasses"); return o; }
     JsonArray UserList(string key, string user) => (D[key] as JsonObject)?[user.ToLower()] as JsonArray ?? new JsonArray();
 
-    // Pages a list: offset or cursor, limit; total=true adds total_count; a cursor is given while more remain.
+    // Pages a list: offset or cursor, limit; total=true adds total_count. A full page carries a cursor, so the
+    // page after the last full one comes back empty and without a cursor, which ends the client's paging.
     static R Page(HttpRequest r, IEnumerable<JsonObject> all, bool nest)
     {
         var items = all.ToList(); int off = 0;
@@ -157,19 +165,21 @@ class Store
         int lim = int.TryParse(r.Query["limit"], out var l) && l > 0 ? l : 500;
         var page = Arr(items.Skip(off).Take(lim));
         var res = new JsonObject { ["data"] = nest ? new JsonObject { ["results"] = page } : page };
-        if (off + lim < items.Count) res["cursor"] = Convert.ToBase64String(Encoding.UTF8.GetBytes((off + lim).ToString()));
+        if (off + lim <= items.Count) res["cursor"] = Convert.ToBase64String(Encoding.UTF8.GetBytes((off + lim).ToString()));
         if (r.Query["total"] == "true") res["total_count"] = items.Count;
         return new R(200, res);
     }
 
-    // Documents of a library as the query asks (latest versions unless latest=false).
+    // Documents of a library as the query asks (latest versions unless latest=false). container_id takes the
+    // folder's subtree unless include_subtree=false; a container given by the path takes the folder alone.
     IEnumerable<JsonObject> DocQuery(string db, IQueryCollection q, string? container = null)
     {
         var ds = Docs.Where(d => Eq(S(d, "database"), db)).ToList();
         var latest = ds.GroupBy(d => L(d["document_number"])).ToDictionary(g => g.Key, g => g.Max(d => L(d["version"])));
+        bool subtree = container == null && q["include_subtree"] != "false";
         container ??= q["container_id"];
         IEnumerable<JsonObject> r = ds;
-        if (!string.IsNullOrEmpty(container)) r = r.Where(d => Eq(S(d, "folder_id"), container));
+        if (!string.IsNullOrEmpty(container)) r = r.Where(d => subtree ? Under(S(d, "folder_id"), container) : Eq(S(d, "folder_id"), container));
         if (q["latest"] != "false") r = r.Where(d => L(d["version"]) == latest[L(d["document_number"])]);
         string dn = q["document_number"].ToString();
         var m = Regex.Match(dn, @"^([<>]=?)?\s*(\d+)$");
@@ -468,6 +478,8 @@ class Store
         if (Is("GET", LIB + "/documents")) return Page(req, DocQuery(G(1), q).Select(DocOut), true);
         if (Is("GET", LIB + "/documents/reserve")) return Ok(new JsonObject { ["document_number"] = NextDocNum(G(1)), ["database"] = G(1) });
         if (Is("GET", LIB + "/documents/([^/]+)")) return DocById(G(2)) is JsonObject d1 ? Ok(DocOut(d1)) : Err(404, "no such document");
+        if (Is("GET", LIB + "/documents/([^/]+)/folders"))
+            return DocById(G(2)) is JsonObject d3 ? Ok(Arr(Folders.Where(f => Eq(S(f, "id"), S(d3, "folder_id"))).Select(FolderOut))) : Err(404, "no such document");
         if (Is("GET", LIB + "/documents/([^/]+)/download"))
             return DocById(G(2)) is JsonObject d2 ? new R(200, Bytes: Bytes(d2), File: S(d2, "name") + "." + S(d2, "extension")) : Err(404, "no such document");
         if (Is("GET", LIB + "/email/([^/]+)"))
@@ -477,6 +489,10 @@ class Store
             var head = Regex.Replace(Regex.Split(Encoding.UTF8.GetString(raw), "\r?\n\r?\n")[0], "\r?\n[ \t]+", " ");
             foreach (var h in new[] { "subject", "from", "to", "cc", "date" })
                 o[h == "date" ? "sent_date" : h] = Regex.Match(head, "^" + h + ":[ \t]*(.*?)\r?$", RegexOptions.IgnoreCase | RegexOptions.Multiline).Groups[1].Value;
+            // The dates as the API gives them (ISO 8601): sent from Date, received from the first Received header's date.
+            string Iso(string v) => DateTimeOffset.TryParse(Regex.Replace(v, @"^\w+,\s*|\s*\(.*\)$", ""), out var t) ? t.UtcDateTime.ToString("yyyy-MM-ddTHH:mm:ssZ") : "";
+            o["sent_date"] = Iso(S(o, "sent_date"));
+            o["received_date"] = Iso(Regex.Match(head, "^received:.*;\\s*(.*?)\r?$", RegexOptions.IgnoreCase | RegexOptions.Multiline).Groups[1].Value);
             o["attachments"] = Arr(Attachments(raw).Select((a, i) => new JsonObject { ["id"] = (i + 1).ToString(), ["name"] = a.Name, ["size"] = a.Data.Length }));
             return Ok(o);
         }
