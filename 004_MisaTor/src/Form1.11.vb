@@ -104,6 +104,9 @@ Partial Public Class Form1
                         If chkLatestVersionsOnly.Checked = False Then
                             url = url & "&latest=false"
                         End If
+                        ' Emails are excluded unless chosen, as on the folder children path below.
+                        If chkEmails.Checked = False Then url = url & "&exclude_emails=true"
+                        If chkDocs.Checked = False And chkEmails.Checked = True Then url = url & "&email_only=true"
 
                         ' A Nothing response ends paging for this URL; documents already exported
                         ' are kept.

@@ -155,17 +155,17 @@ Partial Public Class Form1
                 txtCSVFile.Text = ""
 
                 strMarkedText = CStr(lvItemMarked.Text)
-                ' Search items keep their criteria in the text as comma-separated name=value
+                ' Search items keep their criteria in the text as "~"-separated name=value
                 ' pairs: first the database, then the search value, then any fields. For example,
-                ' "db=X,search=Y,name_or_description=*abc*,custom1=foo" puts X in the database
+                ' "db=X~search=Y~name_or_description=*abc*~custom1=foo" puts X in the database
                 ' box, Y in the CSV file box, abc in the name box, and custom1 with foo in the
-                ' first field row. Text without a comma is left unparsed and the tab does not
+                ' first field row. Text without a "~" is left unparsed and the tab does not
                 ' change.
-                If strMarkedText.Contains(",") = True Then
-                    strArray = strMarkedText.Split(",")
+                If strMarkedText.Contains("~") = True Then
+                    strArray = strMarkedText.Split("~")
                     cbxDatabases.Text = strArray(0).Split("=")(1)
                     ' Only the part after the first "=" and up to the next "=" is kept, so a value
-                    ' containing "=" or "," is cut short.
+                    ' containing "=" or "~" is cut short.
                     strSearch = strArray(1).Split("=")(1)
                     txtCSVFile.Text = strSearch
                     Dim fieldname As String
