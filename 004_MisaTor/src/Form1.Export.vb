@@ -47,6 +47,7 @@ Partial Public Class Form1
                 Using fs As IO.FileStream = IO.File.Create(strPrefix & strFilename)
                     response.GetResponseStream().CopyTo(fs)
                 End Using
+                bolCreated = False
             End Using
             token_expiry = DateAdd(DateInterval.Second, token_expires_seconds, Now())
             exportedwsdocs.Add(document("id"))
@@ -70,7 +71,7 @@ Partial Public Class Form1
             End If
             Return True
         Catch ex As Exception
-            ' A partly written file is removed, so the next attempt can take the same name.
+            ' A partly downloaded file is removed, so the next attempt can take the same name.
             If bolCreated AndAlso IO.File.Exists(strPrefix & strFilename) Then IO.File.Delete(strPrefix & strFilename)
             WriteLog(bolLog, "ERROR: in ExportDoc: " & document("id") & " : " & ex.Message)
             WriteExceptionLog("ERROR: in ExportDoc: " & document("id") & " : " & ex.Message)
