@@ -159,7 +159,7 @@ Partial Public Class Form1
         AddtoMarked()
     End Sub
 
-    Private Sub ImportFoldersToolStripMenuItem_Click_1(sender As Object, e As EventArgs)
+    Private Sub ImportFoldersToolStripMenuItem_Click_1(sender As Object, e As EventArgs) Handles ImportFoldersToolStripMenuItem.Click
         'Import matters into here
         Dim strType As String
         Dim strFolderName As String
@@ -194,7 +194,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub ImportFilesToolStripMenuItem_Click_1(sender As Object, e As EventArgs)
+    Private Sub ImportFilesToolStripMenuItem_Click_1(sender As Object, e As EventArgs) Handles ImportFilesToolStripMenuItem.Click
         'Import matter into here
         Dim strType As String
         Dim strFolderName As String
@@ -242,7 +242,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub ImportFromCSVToolStripMenuItem_Click_1(sender As Object, e As EventArgs)
+    Private Sub ImportFromCSVToolStripMenuItem_Click_1(sender As Object, e As EventArgs) Handles ImportFromCSVToolStripMenuItem.Click
         'must use current node when the menu is loaded
         ImportfromCSVSetup(tvMyMatters.SelectedNode, True)
     End Sub
