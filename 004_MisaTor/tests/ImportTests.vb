@@ -30,6 +30,8 @@ Public Class ImportTests
         Control(form, "cbAuthor").Text = author
         Control(form, "cbDocClass").Text = "DOC"
         Control(form, "cbEmailDocClass").Text = "EMAIL"
+        Control(form, "rbCopy").Checked = True
+        Control(form, "chkCheckForDuplicates").Checked = False
         Return form
     End Function
 
@@ -39,6 +41,49 @@ Public Class ImportTests
 
     Private Function Progress(form As Object) As String()
         Return CType(Control(form, "lvProgress"), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
+    End Function
+
+    ''' <summary>Runs action while answering each InputBox with text, as a user types it.</summary>
+    Private Sub WithInput(text As String, action As Action)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType() Is GetType(Form)).ToList()
+                                   f.Controls.OfType(Of TextBox)().First().Text = text
+                                   f.DialogResult = DialogResult.OK
+                               Next
+                           End Sub
+        t.Start()
+        action()
+        t.Dispose()
+    End Sub
+
+    ''' <summary>Reads a CSV into the mapping list as the file chooser does, then maps its columns.</summary>
+    Private Sub LoadCsv(form As Object, lines As String(), ParamArray fields() As String)
+        Dim csv = Path.Combine(Dir, "import.csv")
+        Directory.CreateDirectory(Dir)
+        File.WriteAllLines(csv, lines)
+        Control(form, "chkFirstRowFieldNames").Checked = True
+        Control(form, "cboDelimiterImport").Text = ","
+        Control(form, "txtCSVImportFile").Text = csv
+        CallMember(form, "ReadCSVImportFile")
+        For i = 0 To fields.Length - 1
+            If fields(i) <> "" Then MappingMenu(form, i, "WeldaVoFieldToolStripMenuItem", fields(i))
+        Next
+    End Sub
+
+    ''' <summary>Selects a mapping row and clicks a context menu item (or a field in its submenu).</summary>
+    Private Sub MappingMenu(form As Object, row As Integer, item As String, Optional field As String = Nothing)
+        Dim lv As ListView = Control(form, "lvCSVImportFieldMappings")
+        For Each li As ListViewItem In lv.Items
+            li.Selected = (li.Index = row)
+        Next
+        CallMember(form, "ctmImportCSVFieldMappings_Opening", form, New ComponentModel.CancelEventArgs())
+        Dim menu As ToolStripMenuItem = Control(form, item)
+        If field Is Nothing Then menu.PerformClick() Else menu.DropDownItems.Cast(Of ToolStripItem)().First(Function(i) i.Tag = field).PerformClick()
+    End Sub
+
+    Private Function Mappings(form As Object) As String
+        Return String.Join(";", CType(Control(form, "lvCSVImportFieldMappings"), ListView).Items.Cast(Of ListViewItem)().Select(Function(li) li.Tag & "|" & li.SubItems(2).Text & "|" & li.SubItems(3).Text))
     End Function
 
     <Fact>
@@ -105,6 +150,50 @@ Public Class ImportTests
         Assert.Contains("No import license: Only 10 documents can be imported", Progress(form))
         Assert.Equal(10, Docs(form, folder.Tag).Count(Function(d) d("name").StartsWith("trial ") And d("name").EndsWith(Stamp)))
         Assert.DoesNotContain(Docs(form, folder.Tag), Function(d) d("name") = "trial 11 " & Stamp)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CsvTestRunThenRunIntoAWorkspaceFolder()
+        Dim form = ImportForm()
+        Dim a = MakeFile("a.txt"), b = MakeFile("b.txt"), c = MakeFile("c.txt")
+        Node(form, "My Matters", "Acme Ltd - Supply Contract")
+        Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
+        Assert.Equal("ACTIVE!100", Control(form, "lblWorkspaceID").Text)
+        LoadCsv(form, {"Title,Writer,Kind,Client,File",
+                       $"Alpha {Stamp},jdoe,DOC,ACME,{a}", $"Beta {Stamp},jdoe,CORR,ACME,{b}",
+                       $"Gamma {Stamp},jdoe,BOGUS,ACME,{c}", $"Delta {Stamp},jdoe,DOC,ACME,{Dir}/missing.txt"},
+                "name", "author", "class", "custom1", "<PATHANDFILENAME>")
+        WithInput("ACME", Sub() MappingMenu(form, 3, "SetDefaultValueToolStripMenuItem"))
+        Dim mapped = Mappings(form)
+        MappingMenu(form, 3, "SaveToolStripMenuItem")
+        MappingMenu(form, 0, "ClearMappingToolStripMenuItem")
+        MappingMenu(form, 0, "ClearAllMappingsToolStripMenuItem")
+        Assert.Equal("||;author||;class||;custom1||;<PATHANDFILENAME>||", Mappings(form))
+        MappingMenu(form, 0, "LoadToolStripMenuItem")
+        Assert.Equal(mapped, Mappings(form))
+        Assert.Equal("custom1|ACME|", Mappings(form).Split(";"c)(3))
+
+        Control(form, "TabControl2").SelectedTab = Control(form, "tabCSVFolders")
+        Control(form, "rbAddDocsToSameFolder").Checked = True
+        Control(form, "txtWorkspaceFolder").Text = "Documents\CSV " & Stamp
+        Control(form, "btnTestCSVImport").PerformClick()
+        Dim test = Progress(form)
+        Assert.Contains("Import location will be Acme Ltd - Supply Contract\Documents\CSV " & Stamp, test)
+        Assert.Contains("classes value BOGUS is invalid in database ACTIVE", test)
+        Assert.Contains("File not found", test)
+        Assert.Contains("Number of docs imported from CSV: 0", test)
+
+        Control(form, "TabControl1").SelectedTab = Control(form, "tabImportCSV")
+        Control(form, "btnRunCSVImport").PerformClick()
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "CSV " & Stamp)
+        Dim byName = Docs(form, folder.Tag).ToDictionary(Function(d) CStr(d("name")), Function(d) d("class") & "|" & d("custom1"))
+        Assert.Equal("DOC|ACME", byName("Alpha " & Stamp))
+        Assert.Equal("CORR|ACME", byName("Beta " & Stamp))
+        Assert.Equal("DOC|ACME", byName("Gamma " & Stamp))
+        Assert.Equal(3, byName.Count)
+        Assert.Contains("File not found", Progress(form))
+        Assert.Contains("Number of docs imported from CSV: 3", Progress(form))
         form.Close()
     End Sub
 End Class
