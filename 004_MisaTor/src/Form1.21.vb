@@ -425,6 +425,7 @@ Partial Public Class Form1
             Dim strDB As String = InputBox("Enter Database name : ")
             SubItem = item.SubItems.Add(strDB)
             SubItem.Tag = strDB
+            item.SubItems.Add("") 'unique identifier, read by the CSV import for every row
 
 
         Catch ex As Exception
