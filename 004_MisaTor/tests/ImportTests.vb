@@ -1,6 +1,6 @@
 Imports System.IO
 
-Public Class ImportTests
+Partial Public Class ImportTests
     ' The server keeps what is imported until it restarts: every run uses new names.
     Private ReadOnly Stamp As String = DateTime.Now.ToString("HHmmssfff")
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "misator-import-" & Stamp)
@@ -194,6 +194,132 @@ Public Class ImportTests
         Assert.Equal(3, byName.Count)
         Assert.Contains("File not found", Progress(form))
         Assert.Contains("Number of docs imported from CSV: 3", Progress(form))
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CsvLookupFilesByWorkspaceAndFolderMappings()
+        Dim form = ImportForm()
+        Dim a = MakeFile("a.txt"), b = MakeFile("b.txt"), c = MakeFile("c.txt")
+        Control(form, "TabControl1").SelectedTab = Control(form, "tabImportCSV")
+        LoadCsv(form, {"Title,Client,Kind,File", $"Claim {Stamp},BETA,Pleadings,{a}", $"Note {Stamp},BETA,Notes,{b}", $"Orphan {Stamp},NOPE,Notes,{c}"},
+                "name", "custom1", "", "<PATHANDFILENAME>")
+        CType(Control(form, "lvCSVImportFieldMappings"), ListView).Items(1).Checked = True
+        WithInput("ACTIVE", Sub() MappingMenu(form, 0, "AddDatabaseNameToolStripMenuItem"))
+        Control(form, "rbCSVImportIntoMetadataWorkspaces").Checked = True
+        Control(form, "TabControl2").SelectedTab = Control(form, "tabCSVFolders")
+        Control(form, "txtWorkspaceFolder").Text = ""
+        Control(form, "rbAddDocsBasedonMetadataMap").Checked = True
+        Control(form, "cboFolderMetadataField").Text = "Kind"
+        Control(form, "btnGetCSVMetadata").PerformClick()
+        Dim folders As ListView = Control(form, "lvCSVFolderMappings")
+        folders.Items.Cast(Of ListViewItem)().Single(Function(li) li.Text = "Notes").Selected = True
+        WithInput("<<custom3>> notes " & Stamp, Sub() Control(form, "AssignToFolderToolStripMenuItem").PerformClick())
+        CallMember(form, "ctmFolderMappings_Opening", form, New ComponentModel.CancelEventArgs())
+        WithInput("map" & Stamp, Sub() Control(form, "SaveFolderMappingsToolStripMenuItem").DropDownItems(0).PerformClick())
+        folders.Items.Clear()
+        CallMember(form, "ctmFolderMappings_Opening", form, New ComponentModel.CancelEventArgs())
+        CType(Control(form, "LoadFolderMappingsToolStripMenuItem"), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem)().First(Function(i) i.Text = "map" & Stamp).PerformClick()
+        Assert.Contains(folders.Items.Cast(Of ListViewItem)(), Function(li) li.SubItems(1).Text = "<<custom3>> notes " & Stamp)
+        Control(form, "btnRunCSVImport").PerformClick()
+        Assert.Contains("No Workspace found", Progress(form))
+        Dim paths = CType(CallMember(form, "RestCall", "/libraries/ACTIVE/documents?name=*" & Stamp, "GET", "")("data")("results"), Object()).
+            ToDictionary(Function(d) CStr(d("name")), Function(d) String.Join("\", CType(CallMember(form, "RestCall", "/libraries/ACTIVE/folders/" & d("folder_id") & "/path", "GET", "")("data"), Object()).Select(Function(f) f("name"))))
+        Assert.Equal("Beta Corp - Litigation\Pleadings", paths("Claim " & Stamp))
+        Assert.Equal("Beta Corp - Litigation\LIT notes " & Stamp, paths("Note " & Stamp))
+        Assert.Equal(2, paths.Count)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CsvWithIdAndVersionColumnsImportsVersions()
+        Dim form = LoggedIn("admin", "admin-pass")
+        Control(form, "cbAuthor").Text = "admin"
+        Control(form, "cbDocClass").Text = "DOC"
+        Control(form, "chkCheckForDuplicates").Checked = False
+        Control(form, "chkSupervisedImport").Checked = True
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
+        LoadCsv(form, {"Id,Ver,Title,File", $"K{Stamp},2,Plan {Stamp},{MakeFile("v2.txt", "two")}", $"K{Stamp},1,Plan {Stamp},{MakeFile("v1.txt", "one")}"}, "", "", "name", "<PATHANDFILENAME>")
+        MappingMenu(form, 0, "SetUniqueIdentifierFieldToolStripMenuItem")
+        MappingMenu(form, 1, "SetVersionFieldToolStripMenuItem")
+        Control(form, "TabControl2").SelectedTab = Control(form, "tabCSVFolders")
+        Control(form, "rbAddDocsToSameFolder").Checked = True
+        Control(form, "btnRunCSVImport").PerformClick()
+        Dim plan = CType(CallMember(form, "RestCall", "/libraries/ACTIVE/documents?latest=false&name=Plan " & Stamp, "GET", "")("data")("results"), Object())
+        Assert.Equal({1, 2}, plan.Select(Function(d) CInt(d("version"))))
+        Assert.Single(plan.Select(Function(d) d("document_number")).Distinct())
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub RequiredSubclassAbortsUntilChosenAndCustomsComeFromTheWorkspace()
+        Dim form = ImportForm()
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Control(form, "cbDocClass").Text = "CONTRACT"
+        Control(form, "cbDocSubClass").Text = ""
+        CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {MakeFile("deal " & Stamp & ".txt")})
+        Assert.Contains(Progress(form), Function(t) t.StartsWith("Import aborted, required fields not found for doc class CONTRACT"))
+        Control(form, "cbDocSubClass").Text = "NDA"
+        CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {MakeFile("deal " & Stamp & ".txt")})
+        Dim deal = Docs(form, folder.Tag).Single(Function(d) d("name") = "deal " & Stamp)
+        Assert.Equal("CONTRACT|NDA|ACME|0001", deal("class") & "|" & deal("subclass") & "|" & deal("custom1") & "|" & deal("custom2"))
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateNeedsSameNameExtensionAndSize()
+        Dim form = ImportForm()
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim original = MakeFile("same " & Stamp & ".txt")
+        CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {original})
+        Dim check = Function(member As String, name As String, file As String)
+                        Dim args As Object() = {name, folder.Tag, file, Nothing}
+                        Dim found = form.GetType().GetMethod(member, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(form, args)
+                        Return If(found, "ACTIVE." & args(3)("document_number"), "")
+                    End Function
+        Dim number = check("IsDuplicate", "same " & Stamp, original)
+        Assert.StartsWith("ACTIVE.", number)
+        Assert.Equal("", check("IsDuplicate", "same " & Stamp, MakeFile("other.txt", "longer content")))
+        File.Copy(original, Path.Combine(Dir, "same " & Stamp & ".pdf"))
+        Assert.Equal("", check("IsDuplicate", "same " & Stamp, Path.Combine(Dir, "same " & Stamp & ".pdf")))
+        Dim extracted = Path.GetTempFileName() & ".txt"
+        File.Copy(original, extracted)
+        Assert.Equal(number, check("IsZipDuplicate", "same " & Stamp, extracted))
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CsvParsingKeepsQuotedDelimitersWithAnyDelimiter()
+        Dim form = OpenForm()
+        Control(form, "chkFirstRowFieldNames").Checked = True
+        Dim csv = MakeFile("semi.csv")
+        File.WriteAllLines(csv, {"Id;Ver;Title", "A; 1 ;""Smith; Jones""", "B;2;""He said """"yes"""""""})
+        Dim dt As DataTable = CallMember(form, "ConvertCsvToDataTable", csv, ";", True, 1)
+        Assert.Equal(GetType(Integer), dt.Columns("Ver").DataType)
+        Assert.Equal({"A|1|Smith; Jones", "B|2|He said ""yes"""}, dt.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray)))
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub VersionImportRefusesARepeatedIdAndVersion()
+        Dim form = ImportForm()
+        Control(form, "TabControl1").SelectedTab = Control(form, "tabImportCSV")
+        LoadCsv(form, {"Id,Ver,Title", "A,1,x", "A,2,y", "A,1,z"}, "", "")
+        MappingMenu(form, 0, "SetUniqueIdentifierFieldToolStripMenuItem")
+        MappingMenu(form, 1, "SetVersionFieldToolStripMenuItem")
+        Dim args As Object() = {Nothing}
+        Assert.False(form.GetType().GetMethod("ValidateCSVForVersionImport", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(form, args))
+        Assert.Contains("Duplicate id/version found for ID:A, Version:1", Progress(form))
+        Assert.Equal("z", Assert.Single(form.FindDuplicateRows(args(0), 0, 1))(2))
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub FolderPathVariablesTakeTheWorkspaceValues()
+        Dim form = OpenForm()
+        Dim ws As New Dictionary(Of String, Object) From {{"name", "Acme Ltd"}, {"custom1", "ACME"}, {"custom3", "CORP"}}
+        Assert.Equal("ACME\CORP\Acme Ltd files\<<other>>", CallMember(form, "CheckForVariablesInFolderPath", "<<custom1>>\<<custom3>>\<<name>> files\<<other>>", ws))
         form.Close()
     End Sub
 End Class
