@@ -48,6 +48,7 @@ Partial Public Class Form1
                            Return control.Checked
                        End Function
             txtServerURL.Text = regKey.GetValue("ServerURL", "")
+            txtExportTo.Text = regKey.GetValue("LastExportLocation", "")
             txtServerURL.AutoCompleteCustomSource.AddRange(CStr(regKey.GetValue("ServerURLHistory", "")).Split({"|"c}, StringSplitOptions.RemoveEmptyEntries))
             txtweldaVoUserID.AutoCompleteCustomSource.AddRange(CStr(regKey.GetValue("UserIDHistory", "")).Split({"|"c}, StringSplitOptions.RemoveEmptyEntries))
             If regKey.GetValue("LoginType", "OAuth") = "weldaVo" Then rbweldaVo.Checked = True Else rbOAuth.Checked = True
@@ -91,6 +92,7 @@ Partial Public Class Form1
         If txtNonDocItemLimit.Text = "" Then txtNonDocItemLimit.Text = "250"
         timeout = CInt(txtTimeout.Text)
         LoadReportSettings()
+        SetProgressView("Messages")
 
         ' Login asks to reconnect unless the status shows no connection (red).
         tsslServer.Text = "Not connected"
