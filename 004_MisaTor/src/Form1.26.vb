@@ -247,12 +247,12 @@ Partial Public Class Form1
         ImportfromCSVSetup(tvMyMatters.SelectedNode, True)
     End Sub
 
-    Private Sub ImportFromZIPToolStripMenuItem_Click_1(sender As Object, e As EventArgs)
+    Private Sub ImportFromZIPToolStripMenuItem_Click_1(sender As Object, e As EventArgs) Handles ImportFromZIPToolStripMenuItem.Click
         Dim selectednode As TreeNode = tvMyMatters.SelectedNode
         ImportFromZIP(selectednode, True)
     End Sub
 
-    Private Sub ImportFromPSTToolStripMenuItem_Click_1(sender As Object, e As EventArgs)
+    Private Sub ImportFromPSTToolStripMenuItem_Click_1(sender As Object, e As EventArgs) Handles ImportFromPSTToolStripMenuItem.Click
         Dim selectednode As TreeNode = tvMyMatters.SelectedNode
         ImportFromPST(selectednode, True)
     End Sub
