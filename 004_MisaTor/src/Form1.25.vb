@@ -376,10 +376,6 @@ Partial Public Class Form1
                                     ' code other than 200 or 201 leads to a retry.
                                     bolfileuploaded = ImportFile(strEmailPath, strpstentryid, "folder", strpstfolderid, strStatusCode, "pst", metadata_collections, 0, 0, 0, doc_metadata, "")
 
-                                    If bolfileuploaded = True Then
-                                        Me.totalimporteddocs += 1
-                                    End If
-
                                     ' The limit is checked after every attempt against the count
                                     ' for the whole run, not for this folder. Exit For leaves the
                                     ' message loop, not just the retry loop. Once the limit is
