@@ -57,10 +57,13 @@ Public Class ZipPstTests
         Return p
     End Function
 
-    ''' <summary>Logs in with the import options filled and selects a node of the workspace tree.</summary>
-    Private Function ImportForm(ParamArray texts() As String) As MisaTor.Form1
-        Dim form = LoggedIn()
-        Control(form, "cbAuthor").Text = "jdoe"
+    ''' <summary>
+    ''' Logs in with the import options filled and selects a node of the workspace tree. Imports go
+    ''' to admin's archive workspace, which no export test reads.
+    ''' </summary>
+    Private Function ImportForm(user As String, ParamArray texts() As String) As MisaTor.Form1
+        Dim form = LoggedIn(user, user & "-pass")
+        Control(form, "cbAuthor").Text = user
         Control(form, "cbDocClass").Text = "DOC"
         Control(form, "cbEmailDocClass").Text = "EMAIL"
         Dim nodes As TreeNodeCollection = CType(Control(form, "tvMyMatters"), TreeView).Nodes
@@ -122,13 +125,13 @@ Public Class ZipPstTests
         For Each n In names
             folderid = CallMember(form, "CreateOrFindFolder", folderid, n, "folder", False, False)("id")
         Next
-        Dim found As Object() = CallMember(form, "RestCall", "/libraries/ACTIVE/folders/" & folderid & "/documents", "GET", "")("data")
+        Dim found As Object() = CallMember(form, "RestCall", "/libraries/ARCHIVE/folders/" & folderid & "/documents", "GET", "")("data")
         Return found.Select(Function(d) CStr(d("name") & "." & d("extension") & " " & d("type") & " " & d("class"))).OrderBy(Function(s) s).ToArray()
     End Function
 
     <Fact>
     Public Sub ZipOpenShowsItsFoldersAndTheFilesOfTheClickedOne()
-        Dim form = ImportForm("My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim form = ImportForm("jdoe", "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
         OpenZip(form, MakeZip("docs.zip", "top.txt", "Letters/a.pdf", "Letters/b.docx", "Letters/Old/c.txt"))
         Assert.Equal("TabImportFromZIP", Control(form, "TabControl1").SelectedTab.Name)
         Assert.Equal("Importing into Acme Ltd - Supply Contract\Documents\Empty folder", Control(form, "lblImportZIPLocation").Text)
@@ -145,7 +148,7 @@ Public Class ZipPstTests
 
     <Fact>
     Public Sub EncryptedZipAsksForThePasswordAndReloadOpensItWithTheOneTyped()
-        Dim form = ImportForm("My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim form = ImportForm("jdoe", "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
         OpenZip(form, Path.Combine(Data, "encrypted.zip"))
         Assert.Empty(Control(form, "tvZIPFolders").Nodes)
         Control(form, "txtZIPPassword").Text = "wrong"
@@ -161,7 +164,7 @@ Public Class ZipPstTests
 
     <Fact>
     Public Sub ZipImportFromHereBringsTheFolderAndItsSubfoldersAndAnInnerZipAsADocument()
-        Dim form = ImportForm("My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim form = ImportForm("admin", "My Matters", "Gamma plc - Old Matter")
         Dim target As String = CType(Control(form, "tvMyMatters"), TreeView).SelectedNode.Tag
         Dim letters = "Letters" & Stamp
         OpenZip(form, MakeZip("mixed.zip", "top.txt", letters & "/a.pdf", letters & "/inner.zip", letters & "/Old/c.txt", "Other/d.txt"))
@@ -177,7 +180,7 @@ Public Class ZipPstTests
 
     <Fact>
     Public Sub PstOpenShowsItsFolderTree()
-        Dim form = ImportForm("My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim form = ImportForm("jdoe", "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
         OpenPst(form, Path.Combine(Data, "sample.pst"))
         Assert.Equal("TabPST", Control(form, "TabControl1").SelectedTab.Name)
         Assert.Equal("Importing into Acme Ltd - Supply Contract\Documents\Empty folder", Control(form, "lblImportPSTLocation").Text)
@@ -189,18 +192,18 @@ Public Class ZipPstTests
 
     <Fact>
     Public Sub PstImportBringsFoldersAndMessagesAndSkipsThemTheSecondTime()
-        Dim form = ImportForm("My Matters", "Acme Ltd - Supply Contract", "Documents")
-        Dim tab As String = CType(Control(form, "tvMyMatters"), TreeView).SelectedNode.Tag
+        Dim form = ImportForm("admin", "My Matters", "Gamma plc - Old Matter")
+        Dim target As String = CType(Control(form, "tvMyMatters"), TreeView).SelectedNode.Tag
         Dim inbox = "Inbox" & Stamp
         OpenPst(form, StampedPst())
         ClickNode(form, "trvPSTFolders", MouseButtons.Right, "Personal Folders", inbox)
         RightClick(Control(form, "trvPSTFolders")).Items("tsmiImportPSTFolders").PerformClick()
-        Assert.Equal({"Delivery dates.msg MIME EMAIL", "Invoice 4711.msg MIME EMAIL"}, Docs(form, tab, inbox))
-        Assert.Equal({"Widget project plan.msg MIME EMAIL"}, Docs(form, tab, inbox, "Projects"))
+        Assert.Equal({"Delivery dates.msg MIME EMAIL", "Invoice 4711.msg MIME EMAIL"}, Docs(form, target, inbox))
+        Assert.Equal({"Widget project plan.msg MIME EMAIL"}, Docs(form, target, inbox, "Projects"))
         Assert.Contains("Number of emails imported from PST: 3", Progress(form))
         RightClick(Control(form, "trvPSTFolders")).Items("tsmiImportPSTFolders").PerformClick()
         Assert.Contains("Number of duplicate emails not imported from PST: 3", Progress(form))
-        Assert.Equal(2, Docs(form, tab, inbox).Length)
+        Assert.Equal(2, Docs(form, target, inbox).Length)
         form.Close()
     End Sub
 
