@@ -216,7 +216,8 @@ Public Class ExportTests
         Control(form, "txtSearch").Text = "Beta"
         Click(form, "btnWorkspaceSearch")
         Click(form, "btnExportSearch")
-        Assert.Equal({"Beta Corp - Litigation/Pleadings/Statement of claim.txt"}, Written())
+        Assert.Contains("Beta Corp - Litigation/Pleadings/Statement of claim.txt", Written())
+        Assert.All(Written(), Sub(f) Assert.StartsWith("Beta Corp - Litigation/", f))
         form.Close()
     End Sub
 

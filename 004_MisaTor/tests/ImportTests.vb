@@ -89,7 +89,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub ImportFilesIntoAFolder()
         Dim form = ImportForm()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Dim paths = {MakeFile("note " & Stamp & ".txt"), MakeFile("scan " & Stamp & ".pdf"), MakeFile("letter " & Stamp & ".docx")}
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", paths)
         Dim mine = Docs(form, folder.Tag).Where(Function(d) d("name").EndsWith(Stamp)).ToList()
@@ -102,7 +102,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub UnknownAuthorIsRefusedBeforeUpload()
         Dim form = ImportForm("nobody")
-        Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "ImportFilesToolStripMenuItem").PerformClick()
         Assert.Contains("Please select a valid author for the import", Messages)
         Assert.Equal("tpImportOptions", Control(form, "tcOptions").SelectedTab.Name)
@@ -114,7 +114,7 @@ Partial Public Class ImportTests
         Dim form = ImportForm()
         Control(form, "chkCheckForDuplicates").Checked = True
         Control(form, "rbMove").Checked = True
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Dim first = MakeFile("memo " & Stamp & ".txt")
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {first})
         Assert.False(File.Exists(first))
@@ -144,7 +144,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub TrialImportStopsAfterTenDocuments()
         Dim form = ImportForm()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Dim paths = Enumerable.Range(1, 11).Select(Function(i) MakeFile("trial " & i & " " & Stamp & ".txt")).ToArray()
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", paths)
         Assert.Contains("No import license: Only 10 documents can be imported", Progress(form))
@@ -238,7 +238,7 @@ Partial Public Class ImportTests
         Control(form, "cbDocClass").Text = "DOC"
         Control(form, "chkCheckForDuplicates").Checked = False
         Control(form, "chkSupervisedImport").Checked = True
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
         LoadCsv(form, {"Id,Ver,Title,File", $"K{Stamp},2,Plan {Stamp},{MakeFile("v2.txt", "two")}", $"K{Stamp},1,Plan {Stamp},{MakeFile("v1.txt", "one")}"}, "", "", "name", "<PATHANDFILENAME>")
         MappingMenu(form, 0, "SetUniqueIdentifierFieldToolStripMenuItem")
@@ -255,7 +255,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub RequiredSubclassAbortsUntilChosenAndCustomsComeFromTheWorkspace()
         Dim form = ImportForm()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "cbDocClass").Text = "CONTRACT"
         Control(form, "cbDocSubClass").Text = ""
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {MakeFile("deal " & Stamp & ".txt")})
@@ -270,7 +270,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub DuplicateNeedsSameNameExtensionAndSize()
         Dim form = ImportForm()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Empty folder")
+        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Dim original = MakeFile("same " & Stamp & ".txt")
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {original})
         Dim check = Function(member As String, name As String, file As String)
