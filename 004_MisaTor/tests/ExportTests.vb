@@ -24,23 +24,6 @@ Public Class ExportTests
         Return form
     End Function
 
-    Private Function Node(form As Object, path As String) As TreeNode
-        Dim nodes As TreeNodeCollection = CType(Control(form, "tvMyMatters"), TreeView).Nodes
-        Dim found As TreeNode = Nothing
-        For Each part In path.Split("/"c)
-            If found IsNot Nothing AndAlso found.Nodes.Count = 0 Then CallMember(form, "TreeDoubleClick", found)
-            found = If(found Is Nothing, nodes, found.Nodes).Cast(Of TreeNode)().First(Function(n) n.Text = part)
-        Next
-        Return found
-    End Function
-
-    ''' <summary>Opens the control's context menu as a right-click does (WM_CONTEXTMENU).</summary>
-    Private Function RightClick(target As Control) As ContextMenuStrip
-        Dim args() As Object = {Message.Create(target.Handle, &H7B, target.Handle, New IntPtr(-1))}
-        GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(target, args)
-        Return target.ContextMenuStrip
-    End Function
-
     ''' <summary>Brings the button's tab to the front and clicks it.</summary>
     Private Sub Click(form As Object, name As String)
         Dim button As Button = Control(form, name)
@@ -52,13 +35,9 @@ Public Class ExportTests
 
     Private Sub Menu(form As Object, path As String, Optional item As String = "ExportFromHereToolStripMenuItem")
         Dim tree As TreeView = Control(form, "tvMyMatters")
-        tree.SelectedNode = Node(form, path)
+        OpenNode(form, path.Split("/"c))
         RightClick(tree).Items(item).PerformClick()
     End Sub
-
-    Private Function Progress(form As Object) As String()
-        Return CType(Control(form, "lvProgress"), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
-    End Function
 
     Private Function Written(Optional under As String = "") As String()
         Dim top = Path.Combine(Root, under)

@@ -62,4 +62,28 @@ Public Module FormHelper
     Public Function CallMember(form As Object, name As String, ParamArray args() As Object) As Object
         Return form.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, args.Select(Function(a) a.GetType()).ToArray(), Nothing).Invoke(form, args)
     End Function
+
+    ''' <summary>Opens tree nodes by their texts as a user double-clicks them; selects the last.</summary>
+    Public Function OpenNode(form As Object, ParamArray texts() As String) As TreeNode
+        Dim nodes As TreeNodeCollection = CType(Control(form, "tvMyMatters"), TreeView).Nodes
+        Dim found As TreeNode = Nothing
+        For Each t In texts
+            found = nodes.Cast(Of TreeNode)().First(Function(n) n.Text = t)
+            CallMember(form, "TreeDoubleClick", found)
+            nodes = found.Nodes
+        Next
+        CType(Control(form, "tvMyMatters"), TreeView).SelectedNode = found
+        Return found
+    End Function
+
+    ''' <summary>Opens the control's context menu as a right-click does (WM_CONTEXTMENU).</summary>
+    Public Function RightClick(target As Control) As ContextMenuStrip
+        Dim args() As Object = {Message.Create(target.Handle, &H7B, target.Handle, New IntPtr(-1))}
+        GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, args)
+        Return target.ContextMenuStrip
+    End Function
+
+    Public Function Progress(form As Object) As String()
+        Return CType(Control(form, "lvProgress"), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
+    End Function
 End Module

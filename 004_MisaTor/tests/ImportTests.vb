@@ -12,19 +12,6 @@ Partial Public Class ImportTests
         Return p
     End Function
 
-    ''' <summary>Opens tree nodes by their texts as a user double-clicks them; selects the last.</summary>
-    Private Function Node(form As Object, ParamArray texts() As String) As TreeNode
-        Dim nodes As TreeNodeCollection = CType(Control(form, "tvMyMatters"), TreeView).Nodes
-        Dim found As TreeNode = Nothing
-        For Each t In texts
-            found = nodes.Cast(Of TreeNode)().First(Function(n) n.Text = t)
-            CallMember(form, "TreeDoubleClick", found)
-            nodes = found.Nodes
-        Next
-        CType(Control(form, "tvMyMatters"), TreeView).SelectedNode = found
-        Return found
-    End Function
-
     Private Function ImportForm(Optional author As String = "jdoe") As Object
         Dim form = LoggedIn()
         Control(form, "cbAuthor").Text = author
@@ -37,10 +24,6 @@ Partial Public Class ImportTests
 
     Private Function Docs(form As Object, folderid As String) As Object()
         Return CallMember(form, "RestCall", "/libraries/ACTIVE/folders/" & folderid & "/documents", "GET", "")("data")
-    End Function
-
-    Private Function Progress(form As Object) As String()
-        Return CType(Control(form, "lvProgress"), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
     End Function
 
     ''' <summary>Runs action while answering each InputBox with text, as a user types it.</summary>
@@ -89,7 +72,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub ImportFilesIntoAFolder()
         Dim form = ImportForm()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
+        Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Dim paths = {MakeFile("note " & Stamp & ".txt"), MakeFile("scan " & Stamp & ".pdf"), MakeFile("letter " & Stamp & ".docx")}
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", paths)
         Dim mine = Docs(form, folder.Tag).Where(Function(d) d("name").EndsWith(Stamp)).ToList()
@@ -102,7 +85,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub UnknownAuthorIsRefusedBeforeUpload()
         Dim form = ImportForm("nobody")
-        Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
+        OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "ImportFilesToolStripMenuItem").PerformClick()
         Assert.Contains("Please select a valid author for the import", Messages)
         Assert.Equal("tpImportOptions", Control(form, "tcOptions").SelectedTab.Name)
@@ -114,7 +97,7 @@ Partial Public Class ImportTests
         Dim form = ImportForm()
         Control(form, "chkCheckForDuplicates").Checked = True
         Control(form, "rbMove").Checked = True
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
+        Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Dim first = MakeFile("memo " & Stamp & ".txt")
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {first})
         Assert.False(File.Exists(first))
@@ -130,12 +113,12 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub ImportFoldersRecreatesTheTree()
         Dim form = ImportForm()
-        Dim tab = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents")
+        Dim tab = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents")
         MakeFile("top.txt")
         MakeFile(Path.Combine("Sub", "inner.txt"))
         CallMember(form, "ImportChosen", tab.Tag, tab.Text, False, "tab", "folders", {Dir})
-        Dim top = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", Path.GetFileName(Dir))
-        Dim inner = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", Path.GetFileName(Dir), "Sub")
+        Dim top = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", Path.GetFileName(Dir))
+        Dim inner = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", Path.GetFileName(Dir), "Sub")
         Assert.Equal("top", Docs(form, top.Tag).Single()("name"))
         Assert.Equal("inner", Docs(form, inner.Tag).Single()("name"))
         form.Close()
@@ -144,7 +127,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub TrialImportStopsAfterTenDocuments()
         Dim form = ImportForm()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
+        Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Dim paths = Enumerable.Range(1, 11).Select(Function(i) MakeFile("trial " & i & " " & Stamp & ".txt")).ToArray()
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", paths)
         Assert.Contains("No import license: Only 10 documents can be imported", Progress(form))
@@ -157,7 +140,7 @@ Partial Public Class ImportTests
     Public Sub CsvTestRunThenRunIntoAWorkspaceFolder()
         Dim form = ImportForm()
         Dim a = MakeFile("a.txt"), b = MakeFile("b.txt"), c = MakeFile("c.txt")
-        Node(form, "My Matters", "Acme Ltd - Supply Contract")
+        OpenNode(form, "My Matters", "Acme Ltd - Supply Contract")
         Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
         Assert.Equal("ACTIVE!100", Control(form, "lblWorkspaceID").Text)
         LoadCsv(form, {"Title,Writer,Kind,Client,File",
@@ -186,7 +169,7 @@ Partial Public Class ImportTests
 
         Control(form, "TabControl1").SelectedTab = Control(form, "tabImportCSV")
         Control(form, "btnRunCSVImport").PerformClick()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "CSV " & Stamp)
+        Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "CSV " & Stamp)
         Dim byName = Docs(form, folder.Tag).ToDictionary(Function(d) CStr(d("name")), Function(d) d("class") & "|" & d("custom1"))
         Assert.Equal("DOC|ACME", byName("Alpha " & Stamp))
         Assert.Equal("CORR|ACME", byName("Beta " & Stamp))
@@ -238,7 +221,7 @@ Partial Public Class ImportTests
         Control(form, "cbDocClass").Text = "DOC"
         Control(form, "chkCheckForDuplicates").Checked = False
         Control(form, "chkSupervisedImport").Checked = True
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
+        Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
         LoadCsv(form, {"Id,Ver,Title,File", $"K{Stamp},2,Plan {Stamp},{MakeFile("v2.txt", "two")}", $"K{Stamp},1,Plan {Stamp},{MakeFile("v1.txt", "one")}"}, "", "", "name", "<PATHANDFILENAME>")
         MappingMenu(form, 0, "SetUniqueIdentifierFieldToolStripMenuItem")
@@ -255,7 +238,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub RequiredSubclassAbortsUntilChosenAndCustomsComeFromTheWorkspace()
         Dim form = ImportForm()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
+        Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "cbDocClass").Text = "CONTRACT"
         Control(form, "cbDocSubClass").Text = ""
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {MakeFile("deal " & Stamp & ".txt")})
@@ -270,7 +253,7 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub DuplicateNeedsSameNameExtensionAndSize()
         Dim form = ImportForm()
-        Dim folder = Node(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
+        Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Dim original = MakeFile("same " & Stamp & ".txt")
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {original})
         Dim check = Function(member As String, name As String, file As String)

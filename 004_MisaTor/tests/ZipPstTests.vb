@@ -66,22 +66,8 @@ Public Class ZipPstTests
         Control(form, "cbAuthor").Text = user
         Control(form, "cbDocClass").Text = "DOC"
         Control(form, "cbEmailDocClass").Text = "EMAIL"
-        Dim nodes As TreeNodeCollection = CType(Control(form, "tvMyMatters"), TreeView).Nodes
-        Dim found As TreeNode = Nothing
-        For Each t In texts
-            found = nodes.Cast(Of TreeNode)().First(Function(n) n.Text = t)
-            CallMember(form, "TreeDoubleClick", found)
-            nodes = found.Nodes
-        Next
-        CType(Control(form, "tvMyMatters"), TreeView).SelectedNode = found
+        OpenNode(form, texts)
         Return form
-    End Function
-
-    ''' <summary>Opens the control's context menu as a right-click does (WM_CONTEXTMENU).</summary>
-    Private Function RightClick(target As Control) As ContextMenuStrip
-        Dim args() As Object = {Message.Create(target.Handle, &H7B, target.Handle, New IntPtr(-1))}
-        GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(target, args)
-        Return target.ContextMenuStrip
     End Function
 
     ''' <summary>Right-clicks the workspace tree and picks the menu item, then "opens" the file as the dialog would.</summary>
@@ -114,10 +100,6 @@ Public Class ZipPstTests
 
     Private Function Paths(nodes As TreeNodeCollection) As IEnumerable(Of String)
         Return AllNodes(nodes).Select(Function(n) n.FullPath)
-    End Function
-
-    Private Function Progress(form As Object) As String()
-        Return CType(Control(form, "lvProgress"), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
     End Function
 
     ''' <summary>The documents of the folder reached from folderid by the folder names, as "name.extension type class".</summary>
