@@ -261,6 +261,7 @@ Partial Public Class Form1
             If cboDelimiterImport.Text <> "" Then
                 strDelimiter = cboDelimiterImport.Text
             End If
+            If strDelimiter = "Tab" Then strDelimiter = vbTab
             csvReader.Delimiters = New String() {strDelimiter}
             csvReader.TextFieldType = FileIO.FieldType.Delimited
             ' Only the first row is read. It supplies the header names, or only the column count

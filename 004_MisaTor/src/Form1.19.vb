@@ -37,6 +37,7 @@ Partial Public Class Form1
             If lvCSVImportFieldMappings.Columns.Count > 3 Then
                 If File.Exists(txtCSVImportFile.Text) Then
                     If cboDelimiterImport.Text <> "" Then delimiter = cboDelimiterImport.Text
+                    If delimiter = "Tab" Then delimiter = vbTab
                     Dim parser As New FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF7)
                     parser.Delimiters = New String() {delimiter}
                     parser.TextFieldType = FileIO.FieldType.Delimited
@@ -202,6 +203,7 @@ Partial Public Class Form1
         Try
             If File.Exists(txtCSVImportFile.Text) Then
                 If cboDelimiterImport.Text <> "" Then delimiter = cboDelimiterImport.Text
+                If delimiter = "Tab" Then delimiter = vbTab
                 ' All rows of one id must be adjacent and in ascending version order. The first
                 ' row of an id creates the document and the later rows are added to it as
                 ' versions. Example: (B,2),(A,1),(B,1) becomes (A,1),(B,1),(B,2), so B version 2
@@ -315,6 +317,7 @@ Partial Public Class Form1
         totalfailedimportededdocs = 0
         totalimporteddocs = 0
         totalsize = 0
+        totalskippedimportededdocs = 0
 
         Try
             WriteLog(bolLog, "Supervised Import Mode " & chkSupervisedImport.Checked.ToString)
@@ -356,6 +359,7 @@ Partial Public Class Form1
                     WriteLog(bolLog, "CSV File failed version import testing")
                 Else
                     If cboDelimiterImport.Text <> "" Then delimiter = cboDelimiterImport.Text
+                    If delimiter = "Tab" Then delimiter = vbTab
                     WriteLog(bolLog, "CSV Import delimiter = " & delimiter)
                     Dim parser As New FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF7)
                     parser.Delimiters = New String() {delimiter}

@@ -108,9 +108,9 @@ Partial Public Class Form1
 
             TabControl1.SelectedTab = tabProgress
 
-            WriteLog(bolLog, "Importing into " & lblImportZIPLocation.Text)
+            WriteLog(bolLog, lblImportZIPLocation.Text)
 
-            lvi = lvProgress.Items.Add("Importing into " & lblImportZIPLocation.Text)
+            lvi = lvProgress.Items.Add(lblImportZIPLocation.Text)
             lvi.ForeColor = Color.DarkBlue
             lvi.EnsureVisible()
 

@@ -190,8 +190,8 @@ Partial Public Class Form1
             TabControl1.SelectedTab = tabProgress
 
             'Log info
-            WriteLog(bolLog, "Importing into " & lblImportPSTLocation.Text)
-            listviewitem = lvProgress.Items.Add("Importing into " & lblImportPSTLocation.Text)
+            WriteLog(bolLog, lblImportPSTLocation.Text)
+            listviewitem = lvProgress.Items.Add(lblImportPSTLocation.Text)
             listviewitem.ForeColor = Color.DarkBlue
             listviewitem.EnsureVisible()
 
@@ -200,6 +200,7 @@ Partial Public Class Form1
             totalfailedimportededdocs = 0
             totalimporteddocs = 0
             totalduplicatedocs = 0
+            totalskippedimportededdocs = 0
             strParentId = txtPSTRootImportID.Text
             foldertype = txtPSTRootFolderType.Text
 

@@ -356,6 +356,8 @@ Partial Class Form1
         '
         'txtweldaVoUserID
         '
+        Me.txtweldaVoUserID.AutoCompleteMode = System.Windows.Forms.AutoCompleteMode.SuggestAppend
+        Me.txtweldaVoUserID.AutoCompleteSource = System.Windows.Forms.AutoCompleteSource.CustomSource
         Me.txtweldaVoUserID.Location = New System.Drawing.Point(86, 34)
         Me.txtweldaVoUserID.Name = "txtweldaVoUserID"
         Me.txtweldaVoUserID.Size = New System.Drawing.Size(172, 20)
@@ -373,6 +375,8 @@ Partial Class Form1
         '
         'txtServerURL
         '
+        Me.txtServerURL.AutoCompleteMode = System.Windows.Forms.AutoCompleteMode.SuggestAppend
+        Me.txtServerURL.AutoCompleteSource = System.Windows.Forms.AutoCompleteSource.CustomSource
         Me.txtServerURL.Location = New System.Drawing.Point(86, 58)
         Me.txtServerURL.Name = "txtServerURL"
         Me.txtServerURL.Size = New System.Drawing.Size(354, 20)

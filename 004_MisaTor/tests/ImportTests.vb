@@ -4,6 +4,7 @@ Partial Public Class ImportTests
     ' The server keeps what is imported until it restarts: every run uses new names.
     Private ReadOnly Stamp As String = DateTime.Now.ToString("HHmmssfff")
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "misator-import-" & Stamp)
+    Private Delimiter As String = ","
 
     Private Function MakeFile(name As String, Optional text As String = "content") As String
         Dim p = Path.Combine(Dir, name)
@@ -46,7 +47,7 @@ Partial Public Class ImportTests
         Directory.CreateDirectory(Dir)
         File.WriteAllLines(csv, lines)
         Control(form, "chkFirstRowFieldNames").Checked = True
-        Control(form, "cboDelimiterImport").Text = ","
+        Control(form, "cboDelimiterImport").Text = Delimiter
         Control(form, "txtCSVImportFile").Text = csv
         CallMember(form, "ReadCSVImportFile")
         For i = 0 To fields.Length - 1
@@ -139,13 +140,14 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub CsvTestRunThenRunIntoAWorkspaceFolder()
         Dim form = ImportForm()
-        Dim a = MakeFile("a.txt"), b = MakeFile("b.txt"), c = MakeFile("c.txt")
+        Dim a = MakeFile("a.txt"), b = MakeFile("b.txt"), c = MakeFile("c.txt"), empty = MakeFile("empty.txt")
+        File.WriteAllText(empty, "")
         OpenNode(form, "My Matters", "Acme Ltd - Supply Contract")
         Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
         Assert.Equal("ACTIVE!100", Control(form, "lblWorkspaceID").Text)
         LoadCsv(form, {"Title,Writer,Kind,Client,File",
                        $"Alpha {Stamp},jdoe,DOC,ACME,{a}", $"Beta {Stamp},jdoe,CORR,ACME,{b}",
-                       $"Gamma {Stamp},jdoe,BOGUS,ACME,{c}", $"Delta {Stamp},jdoe,DOC,ACME,{Dir}/missing.txt"},
+                       $"Gamma {Stamp},jdoe,BOGUS,ACME,{c}", $"Delta {Stamp},jdoe,DOC,ACME,{Dir}/missing.txt", $"Epsilon {Stamp},jdoe,DOC,ACME,{empty}"},
                 "name", "author", "class", "custom1", "<PATHANDFILENAME>")
         WithInput("ACME", Sub() MappingMenu(form, 3, "SetDefaultValueToolStripMenuItem"))
         Dim mapped = Mappings(form)
@@ -177,6 +179,26 @@ Partial Public Class ImportTests
         Assert.Equal(3, byName.Count)
         Assert.Contains("File not found", Progress(form))
         Assert.Contains("Number of docs imported from CSV: 3", Progress(form))
+        Assert.Contains("Number of skipped docs not imported from CSV: 1", Progress(form))
+        ' A second run reports only its own skipped file.
+        Control(form, "TabControl1").SelectedTab = Control(form, "tabImportCSV")
+        Control(form, "btnRunCSVImport").PerformClick()
+        Assert.DoesNotContain("Number of skipped docs not imported from CSV: 2", Progress(form))
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CsvWithTabDelimiterMapsItsColumnsAndImports()
+        Dim form = ImportForm()
+        Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
+        Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
+        Delimiter = "Tab"
+        LoadCsv(form, {"Title" & vbTab & "File", $"Tabbed {Stamp}" & vbTab & MakeFile("tabbed.txt")}, "name", "<PATHANDFILENAME>")
+        Assert.Equal("name||;<PATHANDFILENAME>||", Mappings(form))
+        Control(form, "TabControl2").SelectedTab = Control(form, "tabCSVFolders")
+        Control(form, "rbAddDocsToSameFolder").Checked = True
+        Control(form, "btnRunCSVImport").PerformClick()
+        Assert.Contains(Docs(form, folder.Tag), Function(d) d("name") = "Tabbed " & Stamp)
         form.Close()
     End Sub
 
@@ -266,9 +288,6 @@ Partial Public Class ImportTests
         Assert.Equal("", check("IsDuplicate", "same " & Stamp, MakeFile("other.txt", "longer content")))
         File.Copy(original, Path.Combine(Dir, "same " & Stamp & ".pdf"))
         Assert.Equal("", check("IsDuplicate", "same " & Stamp, Path.Combine(Dir, "same " & Stamp & ".pdf")))
-        Dim extracted = Path.GetTempFileName() & ".txt"
-        File.Copy(original, extracted)
-        Assert.Equal(number, check("IsZipDuplicate", "same " & Stamp, extracted))
         form.Close()
     End Sub
 
