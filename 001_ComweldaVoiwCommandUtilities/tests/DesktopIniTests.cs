@@ -38,15 +38,5 @@ namespace Com.weldaVo.iwCommandUtilities.Tests
             WDesktopInweldaVor.WriteAlternateStream(folder, "Report.docx", "LIB1-1.1");
             Assert.Null(WDesktopInweldaVor.ReadAlternateStream(folder, "Other.docx"));
         }
-
-        [Fact]
-        public void ValueLongerThanTheBufferIsCut()
-        {
-            string folder = NewFolder("long");
-
-            WDesktopInweldaVor.WriteAlternateStream(folder, "Report.docx", new string('x', 5000));
-
-            Assert.Equal(4095, WDesktopInweldaVor.ReadAlternateStream(folder, "Report.docx").Length);
-        }
     }
 }

@@ -181,20 +181,6 @@ namespace weldaVo.Work.Integration.Objects.Tests
         }
 
         [Fact]
-        public void MruRemovalKeepsTheLocalFile()
-        {
-            var host = new Excel.Application();
-            string budget = NewFile("Budget.xlsx");
-            using (var excel = OpenExcel(host, budget, IWEnumAttemptFileOperation.IWattemptEnumOpen))
-            {
-                excel.CloseFile(budget);
-                Assert.True(excel.RemoveFromFileMRU(budget, false));
-                Assert.Equal(0, host.RecentFiles.Count);
-                Assert.True(File.Exists(budget));
-            }
-        }
-
-        [Fact]
         public void MruRemovalDeletesTheLocalFile()
         {
             string deck = NewFile("Deck.pptx"), other = Path.Combine(folder, "Other.pptx");

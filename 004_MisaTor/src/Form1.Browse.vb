@@ -17,12 +17,12 @@ Partial Public Class Form1
             tvSearch.Nodes.Clear()
             tvSearch.ImageList = ImageList1
             If txtSearch.Text <> "" Then criteria.Add(New KeyValuePair(Of String, String)("name_or_description", "*" & txtSearch.Text & "*"))
-            For Each field In {New With {.Name = cboSearchField1.Text, .Value = txtSearchField1.Text},
-                               New With {.Name = cboSearchField2.Text, .Value = txtSearchField2.Text},
-                               New With {.Name = cboSearchField3.Text, .Value = txtSearchField3.Text}}
+            Dim combos() As ComboBox = {cboSearchField1, cboSearchField2, cboSearchField3}
+            Dim values() As TextBox = {txtSearchField1, txtSearchField2, txtSearchField3}
+            For i As Integer = 0 To 2
                 ' The combo entries read "Label (fieldid)".
-                If field.Name.Contains("(") And field.Value <> "" Then
-                    criteria.Add(New KeyValuePair(Of String, String)(field.Name.Substring(field.Name.LastIndexOf("(") + 1).TrimEnd(")"c), field.Value))
+                If combos(i).Text.Contains("(") And values(i).Text <> "" Then
+                    criteria.Add(New KeyValuePair(Of String, String)(combos(i).Text.Substring(combos(i).Text.LastIndexOf("(") + 1).TrimEnd(")"c), values(i).Text))
                 End If
             Next
 
@@ -40,19 +40,20 @@ Partial Public Class Form1
             End If
 
             For Each row As String() In rows
-                Dim hasCSV As Boolean = False
-                Dim database As String = GetCSVString(cbxDatabases.Text, row, hasCSV)
+                Dim database As String = GetCSVString(cbxDatabases.Text, row, False)
                 Dim query As String = ""
                 For Each criterion In criteria
-                    Dim value As String = GetCSVString(criterion.Value, row, hasCSV)
+                    Dim value As String = GetCSVString(criterion.Value, row, False)
                     If value <> "" Then query &= "&" & criterion.Key & "=" & Uri.EscapeDataString(value)
                 Next
                 Dim nextcursor As String = ""
                 Do
-                    Dim results = RestCall("/libraries/" & database & "/workspaces?paging_mode=standard_cursor&sort_order=asc&total=true&limit=" & txtNonDocItemLimit.Text & query &
-                                           If(nextcursor <> "", "&cursor=" & Uri.EscapeDataString(nextcursor), ""), "GET")
+                    Dim endpoint As String = "/libraries/" & database & "/workspaces?paging_mode=standard_cursor&sort_order=asc&total=true&limit=" & txtNonDocItemLimit.Text & query
+                    If nextcursor <> "" Then endpoint &= "&cursor=" & Uri.EscapeDataString(nextcursor)
+                    Dim results = RestCall(endpoint, "GET")
                     If results Is Nothing OrElse Not results.containskey("data") Then Exit Do
-                    nextcursor = If(results.containskey("cursor"), results("cursor"), "")
+                    nextcursor = ""
+                    If results.containskey("cursor") Then nextcursor = results("cursor")
                     For Each workspace In results("data")("results")
                         Dim node As TreeNode = tvSearch.Nodes.Add(workspace("name"))
                         node.Tag = workspace("id")

@@ -14,8 +14,9 @@ Partial Public Class Form1
         Dim strName As String = CheckName(CStr(document("name")))
         Dim strFilename As String = location & "\" & strName & "." & document("extension")
         ' As ExportFolder does, the "\\?\" prefix lets the file calls pass the usual path length limit.
-        Dim strPrefix As String = If(chkUseLongFilePaths.Checked, "\\?\", "")
+        Dim strPrefix As String = ""
         Dim bolCreated As Boolean = False
+        If chkUseLongFilePaths.Checked Then strPrefix = "\\?\"
         Dim created As Object = document("create_date")
         Dim edited As Object = document("edit_date")
 
@@ -57,9 +58,16 @@ Partial Public Class Form1
             ' An e-mail's file can take its sent or received date instead of the profile dates.
             If document("wstype") = "email" And (cboEmailCreated.Text Like "Email*" Or cboEmailEdited.Text Like "Email*") Then
                 Dim email = RestCall("/libraries/" & document("database") & "/email/" & document("id"), "GET")("data")
-                Dim pick = Function(choice As String, profiledate As Object) If(choice = "Email sent date/time", email("sent_date"), If(choice = "Email received date/time", email("received_date"), profiledate))
-                created = pick(cboEmailCreated.Text, created)
-                edited = pick(cboEmailEdited.Text, edited)
+                If cboEmailCreated.Text = "Email sent date/time" Then
+                    created = email("sent_date")
+                ElseIf cboEmailCreated.Text = "Email received date/time" Then
+                    created = email("received_date")
+                End If
+                If cboEmailEdited.Text = "Email sent date/time" Then
+                    edited = email("sent_date")
+                ElseIf cboEmailEdited.Text = "Email received date/time" Then
+                    edited = email("received_date")
+                End If
             End If
             UpdateFileTimeStamps(strPrefix & strFilename, created, edited, edited)
 
@@ -87,7 +95,8 @@ Partial Public Class Form1
         Dim folders = RestCall("/libraries/" & document("database") & "/documents/" & document("id") & "/folders", "GET")
         If folders IsNot Nothing Then
             For Each folder In folders("data")
-                paths &= If(paths = "", "", "~") & GetFolderPath(folder("id"))
+                If paths <> "" Then paths &= "~"
+                paths &= GetFolderPath(folder("id"))
             Next
         End If
         Return paths
@@ -115,7 +124,11 @@ Partial Public Class Form1
         For i As Integer = 4 To 1 Step -1
             If value.Contains("%csv" & i) Then
                 hasCSV = True
-                value = value.Replace("%csv" & i, If(i <= row.Length, row(i - 1), ""))
+                If i <= row.Length Then
+                    value = value.Replace("%csv" & i, row(i - 1))
+                Else
+                    value = value.Replace("%csv" & i, "")
+                End If
             End If
         Next
         Return value

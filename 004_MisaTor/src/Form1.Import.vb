@@ -66,8 +66,7 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Imports the chosen files into folderid, or for "folders" recreates each chosen directory as
-    ''' a folder below folderid with its files and subdirectories. bolTest lists what would be
-    ''' imported without uploading.
+    ''' a folder below folderid with its files and subdirectories.
     ''' </summary>
     Private Sub ImportChosen(folderid As String, foldername As String, bolTest As Boolean, imagekey As String, importtype As String, paths As String())
         Dim lvi As ListViewItem
@@ -104,26 +103,16 @@ Partial Public Class Form1
                 If bolProcessing = False Then Exit For
                 If importtype = "folders" Then
                     Dim dirname As String = Path.GetFileName(p.TrimEnd(Path.DirectorySeparatorChar, "\"c))
-                    If bolTest Then
-                        lvi = lvProgress.Items.Add("Directory will be imported into " & foldername & "\" & dirname & ": " & p)
-                        lvi.ForeColor = Color.Green
+                    Dim newfolder As Object = CreateOrFindFolder(folderid, dirname, imagekey, False, False)
+                    If newfolder Is Nothing Then
+                        lvi = lvProgress.Items.Add("Unable to create folder " & dirname & " in " & foldername)
+                        lvi.ForeColor = Color.Red
+                        WriteException("Unable to create folder " & dirname & " in " & foldername)
                     Else
-                        Dim newfolder As Object = CreateOrFindFolder(folderid, dirname, imagekey, False, False)
-                        If newfolder Is Nothing Then
-                            lvi = lvProgress.Items.Add("Unable to create folder " & dirname & " in " & foldername)
-                            lvi.ForeColor = Color.Red
-                            WriteException("Unable to create folder " & dirname & " in " & foldername)
-                        Else
-                            ImportFolder(p, newfolder("id"), "folder", newfolder("name"))
-                        End If
+                        ImportFolder(p, newfolder("id"), "folder", newfolder("name"))
                     End If
                 Else
-                    If bolTest Then
-                        lvi = lvProgress.Items.Add("File will be imported into " & foldername & ": " & p)
-                        lvi.ForeColor = Color.Green
-                    Else
-                        ImportOneFile(p, folderid, foldername)
-                    End If
+                    ImportOneFile(p, folderid, foldername)
                 End If
             Next
         Catch ex As Exception
@@ -272,7 +261,13 @@ Partial Public Class Form1
             End If
             If result Is Nothing Then Return Nothing
             result = result("data")
-            WriteLog(bolLog, "Folder created " & result("id") & " " & foldername & If(bolCSV, " (CSV import)", If(bolPST, " (PST import)", "")))
+            If bolCSV Then
+                WriteLog(bolLog, "Folder created " & result("id") & " " & foldername & " (CSV import)")
+            ElseIf bolPST Then
+                WriteLog(bolLog, "Folder created " & result("id") & " " & foldername & " (PST import)")
+            Else
+                WriteLog(bolLog, "Folder created " & result("id") & " " & foldername)
+            End If
             Return result
         Catch ex As Exception
             WriteLog(bolLog, "ERROR: in CreateOrFindFolder: " & parentid & " " & foldername & " : " & ex.Message)

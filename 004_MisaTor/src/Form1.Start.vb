@@ -43,10 +43,6 @@ Partial Public Class Form1
         Try
             regKey = My.Computer.Registry.CurrentUser.OpenSubKey(SOFTWARE_REG_ENTRY, False)
             If regKey Is Nothing Then regKey = My.Computer.Registry.CurrentUser.CreateSubKey(SOFTWARE_REG_ENTRY)
-            Dim flag = Function(name As String, control As CheckBox) As Boolean
-                           control.Checked = (regKey.GetValue(name, If(control.Checked, "Y", "N")) = "Y")
-                           Return control.Checked
-                       End Function
             txtServerURL.Text = regKey.GetValue("ServerURL", "")
             txtExportTo.Text = regKey.GetValue("LastExportLocation", "")
             txtServerURL.AutoCompleteCustomSource.AddRange(CStr(regKey.GetValue("ServerURLHistory", "")).Split({"|"c}, StringSplitOptions.RemoveEmptyEntries))
@@ -54,22 +50,18 @@ Partial Public Class Form1
             If regKey.GetValue("LoginType", "OAuth") = "weldaVo" Then rbweldaVo.Checked = True Else rbOAuth.Checked = True
             LoginOptions()
             If rbweldaVo.Checked Then txtweldaVoUserID.Text = regKey.GetValue("weldaVoUserID", "")
-            flag("ExportDocs", chkDocs)
-            flag("ExportEmails", chkEmails)
-            flag("ExportAttachments", chkAttachments)
-            flag("SkipEmptyFolders", chkSkipEmptyFolders)
-            flag("IgnoreDuplicateExports", chkIgnoreDuplicateExports)
-            flag("SkipSearchFolders", chkSkipSearchFolders)
-            flag("LatestVersion", chkLatestVersionsOnly)
-            flag("ExportOrphaned", chkOrphaned)
-            flag("Debug", chkDebug)
-            flag("ExportUsingFolderID", chkFolderIDExport)
-            flag("CheckForDuplicates", chkCheckForDuplicates)
-            flag("SupervisedImportMode", chkSupervisedImport)
-            flag("ExtractZipFiles", chkExtractZipFiles)
-            flag("ImportNestedZip", chkNestedZip)
-            flag("ViewZipFiles", chkViewZipFiles)
-            flag("ExportUsingLongFilePaths", chkUseLongFilePaths)
+            ' Each check box keeps its state when its value is not saved.
+            Dim flagnames() As String = {"ExportDocs", "ExportEmails", "ExportAttachments", "SkipEmptyFolders", "IgnoreDuplicateExports", "SkipSearchFolders", "LatestVersion", "ExportOrphaned",
+                                         "Debug", "ExportUsingFolderID", "CheckForDuplicates", "SupervisedImportMode", "ExtractZipFiles", "ImportNestedZip", "ViewZipFiles", "ExportUsingLongFilePaths"}
+            Dim flagboxes() As CheckBox = {chkDocs, chkEmails, chkAttachments, chkSkipEmptyFolders, chkIgnoreDuplicateExports, chkSkipSearchFolders, chkLatestVersionsOnly, chkOrphaned,
+                                           chkDebug, chkFolderIDExport, chkCheckForDuplicates, chkSupervisedImport, chkExtractZipFiles, chkNestedZip, chkViewZipFiles, chkUseLongFilePaths}
+            For i As Integer = 0 To flagboxes.Length - 1
+                If flagboxes(i).Checked Then
+                    flagboxes(i).Checked = (regKey.GetValue(flagnames(i), "Y") = "Y")
+                Else
+                    flagboxes(i).Checked = (regKey.GetValue(flagnames(i), "N") = "Y")
+                End If
+            Next
             txtBatchSize.Text = regKey.GetValue("BatchSize", "")
             txtTimeout.Text = regKey.GetValue("Timeout", "")
             txtNonDocItemLimit.Text = regKey.GetValue("NonDocItemLimit", "")

@@ -1,6 +1,7 @@
+' Stand-in for the shell's icon API, which is not here: each file type gets one plain image of
+' the requested size.
 ''' <summary>
-''' Icons for the ZIP tree. The shell's icon API is not here, so each file type gets a plain image
-''' of the requested size.
+''' Icons for the ZIP tree.
 ''' </summary>
 Public Class GetIcon
     Public Enum IconSize

@@ -12,7 +12,8 @@ Public Class SvgHelper
     Public Shared Function AddSvgToHtml(svgPath As String, width As String, height As String, cssClass As String, altText As String) As String
         Dim svg As String = File.ReadAllText(svgPath)
         svg = Regex.Replace(svg, "<\?xml[^>]*\?>|<!DOCTYPE[^>]*>", "", RegexOptions.IgnoreCase).Trim()
-        Dim style As String = "width:" & width & ";" & If(height = "0px" Or height = "", "", "height:" & height & ";")
+        Dim style As String = "width:" & width & ";"
+        If height <> "0px" And height <> "" Then style &= "height:" & height & ";"
         Return "<div class=""" & cssClass & """ title=""" & Net.WebUtility.HtmlEncode(altText) & """ style=""" & style & """>" &
             Regex.Replace(svg, "<svg\b", "<svg width=""100%""", RegexOptions.IgnoreCase) & "</div>"
     End Function

@@ -45,7 +45,9 @@ Public Class frmMyMatters
     Private Sub btnAdd_Click(sender As Object, e As EventArgs) Handles btnAdd.Click
         If lbCategories.SelectedItem Is Nothing Then Exit Sub
         Dim category As KeyValuePair(Of String, String) = lbCategories.SelectedItem
-        Dim result = Main.RestCall("/libraries/" & libraryid & "/users/" & userid & "/my-matters/" & If(category.Value = "", "", "categories/" & category.Value & "/") & "children", "POST",
+        Dim endpoint As String = "/libraries/" & libraryid & "/users/" & userid & "/my-matters/"
+        If category.Value <> "" Then endpoint &= "categories/" & category.Value & "/"
+        Dim result = Main.RestCall(endpoint & "children", "POST",
                                    New Web.Script.Serialization.JavaScriptSerializer().Serialize(New Dictionary(Of String, String) From {{"id", wsid}}))
         If result Is Nothing Then
             MessageBox.Show("Unable to add " & wsname & " to My Matters")

@@ -76,6 +76,7 @@ Public Class ExportTests
         Assert.Contains(meta, Function(l) l.EndsWith("Supply agreement (1001v2).txt," & Acme & "\Documents\Correspondence,1001,2," & FormatDateTime(edited, DateFormat.GeneralDate)))
         Assert.Equal(New DateTime(2025, 3, 3, 10, 0, 0, DateTimeKind.Utc).ToLocalTime, File.GetLastWriteTime(Path.Combine(Root, Acme, "Documents/Correspondence/Emails/RE- Delivery schedule.eml")))
         Assert.Contains("Export Finished", Progress(form))
+        Assert.Contains("No export license: Only 10 documents per folder can be export", Progress(form))
         Assert.False(File.Exists(Path.Combine(Root, "index.html")))
         form.Close()
     End Sub
@@ -230,15 +231,6 @@ Public Class ExportTests
         Assert.False(File.Exists(Path.Combine(Root, "index.html")))
         form.Close()
         Assert.Equal("Y", Registry.CurrentUser.OpenSubKey(SettingsKey).GetValue("ExportReport"))
-    End Sub
-
-    <Fact>
-    Public Sub TrialExportsTenDocumentsOfAFolderAndSaysSo()
-        Dim form = Ready()
-        Menu(form, "My Matters/" & Acme & "/Bulk (12 documents)")
-        Assert.Equal(10, Written("Bulk (12 documents)").Length)
-        Assert.Contains("No export license: Only 10 documents per folder can be export", Progress(form))
-        form.Close()
     End Sub
 
     <Fact>

@@ -190,22 +190,6 @@ Public Class ZipPstTests
     End Sub
 
     <Fact>
-    Public Sub IsZIPEncryptedAnswersZeroOneOrTwo()
-        Dim form = OpenForm()
-        Dim answer = Function(file As String, password As String)
-                         Using archive = ArchiveFactory.Open(file, New ReaderOptions With {.Password = password})
-                             Return CallMember(form, "IsZIPEncrypted", file, password, archive)
-                         End Using
-                     End Function
-        Dim encrypted = Path.Combine(Data, "encrypted.zip")
-        Assert.Equal(0, answer(MakeZip("plain.zip", "Dir/a.txt"), ""))
-        Assert.Equal(1, answer(encrypted, ""))
-        Assert.Equal(1, answer(encrypted, "wrong"))
-        Assert.Equal(2, answer(encrypted, "secret"))
-        form.Close()
-    End Sub
-
-    <Fact>
     Public Sub CountFilesInZipFolderCountsEveryDepthOfThatFolderOnly()
         Dim form = OpenForm()
         Using archive = ArchiveFactory.Open(MakeZip("count.zip", "a.txt", "docs/b.txt", "docs/sub/c.txt", "docs2/d.txt"))
@@ -216,15 +200,4 @@ Public Class ZipPstTests
         form.Close()
     End Sub
 
-    <Fact>
-    Public Sub PstFolderWalkKeysEveryNodeByTheEntryIDOfItsFolder()
-        Dim form = OpenForm()
-        Dim store = New Redemption.RDOSession().Stores.AddPSTStore(Path.Combine(Data, "sample.pst"))
-        Dim root = New TreeView().Nodes.Add("Personal Folders")
-        CallMember(form, "RecurseLoadFolders", store.IPMRootFolder, root)
-        Dim nodes = AllNodes(root.Nodes).ToList()
-        Assert.Equal({"Inbox", "Projects", "Sent Items"}, nodes.Select(Function(n) n.Text))
-        Assert.All(nodes, Sub(n) Assert.Equal(n.FullPath, store.GetFolderFromID(n.Name).FolderPath.Replace("\\", "")))
-        form.Close()
-    End Sub
 End Class

@@ -265,9 +265,6 @@ class Store
         var req = ctx.Request; string path = req.Path.Value ?? "/";
         if (Regex.IsMatch(path, "licen[cs]e", RI)) return Err(403, "licence files are not served");
         if (!(Eq(req.Host.Host, "localhost") || IPAddress.TryParse(req.Host.Host, out _))) return DownloadHost(ctx, path);
-        if (path == "/") return new R(200, Bytes: Encoding.UTF8.GetBytes("Document server stand-in\n"), Type: "text/plain");
-        if (path == "/cloud")
-            return new R(200, Bytes: Encoding.UTF8.GetBytes($"<html><body><h1>Cloud service stand-in</h1><p>{WebUtility.HtmlEncode(req.QueryString.Value)}</p></body></html>"), Type: "text/html");
         if (path == "/auth/oauth2/token") return Token(Form(req, body));
         if (path == "/auth/oauth2/authorize") return Authorize(Form(req, body));
         var who = Auth(req);
@@ -299,8 +296,6 @@ class Store
                 $"  <SyseroCloudURL>{local}/cloud?email=##emailaddress##&amp;user=##username##&amp;company=##companyname##</SyseroCloudURL>\n</ServiceUrls>\n";
             return new R(200, Bytes: Encoding.UTF8.GetBytes(xml), Type: "text/xml");
         }
-        if (path == "/" || path.StartsWith("/downloads", IC))
-            return new R(200, Bytes: Encoding.UTF8.GetBytes("<html><body><h1>Downloads (stand-in)</h1><p>No newer version.</p></body></html>"), Type: "text/html");
         return Err(404, "not found");
     }
 
@@ -372,7 +367,6 @@ class Store
 
         if (Is("GET", "/libraries")) return Page(req, Objs("libraries").Select(l => { var o = l.DeepClone().AsObject(); o["wstype"] = "library"; return o; }), false);
         if (Is("GET", "/workspaces")) return Page(req, WsSearch(null, q), true);
-        if (Is("GET", LIB)) return Ok(ById("libraries", G(1))!.DeepClone());
         if (Is("GET", LIB + "/captions"))
             return Page(req, Objs("captions").Select(c => { var o = c.DeepClone().AsObject(); o["locale"] = "1033"; o["database"] = G(1); return o; }), false);
         if (Is("GET", LIB + "/classes"))
@@ -388,7 +382,6 @@ class Store
         if (Is("GET", LIB + "/users"))
             return Page(req, Objs("users").Where(u => (q["alias"].Count == 0 || Eq(S(u, "id"), q["alias"]))
                 && (string.IsNullOrEmpty(q["query"]) || Like(S(u, "id"), q["query"]!) || Like(S(u, "full_name"), q["query"]!))).Select(UserOut), false);
-        if (Is("GET", LIB + "/users/([^/]+)")) return User(G(2)) is JsonObject u0 ? Ok(UserOut(u0)) : Err(404, "no such user");
         if (Is("GET", LIB + "/users/([^/]+)/role"))
             return User(G(2)) is JsonObject u1 ? new R(200, new JsonObject { ["role_alias"] = S(u1, "role"), ["data"] = new JsonObject { ["role_alias"] = S(u1, "role") } }) : Err(404, "no such user");
         if (Is("GET", LIB + "/roles/([^/]+)"))
@@ -477,7 +470,6 @@ class Store
             return ById("folders", G(2)) is JsonObject f3 ? Upload(f3, req, body, who, p.EndsWith("/supervised", IC)) : Err(404, "no such folder");
         if (Is("GET", LIB + "/documents")) return Page(req, DocQuery(G(1), q).Select(DocOut), true);
         if (Is("GET", LIB + "/documents/reserve")) return Ok(new JsonObject { ["document_number"] = NextDocNum(G(1)), ["database"] = G(1) });
-        if (Is("GET", LIB + "/documents/([^/]+)")) return DocById(G(2)) is JsonObject d1 ? Ok(DocOut(d1)) : Err(404, "no such document");
         if (Is("GET", LIB + "/documents/([^/]+)/folders"))
             return DocById(G(2)) is JsonObject d3 ? Ok(Arr(Folders.Where(f => Eq(S(f, "id"), S(d3, "folder_id"))).Select(FolderOut))) : Err(404, "no such document");
         if (Is("GET", LIB + "/documents/([^/]+)/download"))

@@ -1,3 +1,4 @@
+// OleMessageFilter below is a stand-in for COM's message filter, which is not here.
 using System.Runtime.InteropServices;
 
 namespace weldaVo.Utilities
@@ -17,24 +18,17 @@ namespace weldaVo.Utilities
     }
 
     /// <summary>
-    /// Message filter that retries calls a busy COM server rejects. There is no COM here, so it
-    /// only keeps the registration count of the calling code.
+    /// Message filter that retries calls a busy COM server rejects. There is no COM here, so
+    /// registering and revoking do nothing.
     /// </summary>
     public static class OleMessageFilter
     {
-        public static int Registered { get; private set; }
-
         public static void Register()
         {
-            Registered++;
         }
 
         public static void Revoke()
         {
-            if (Registered > 0)
-            {
-                Registered--;
-            }
         }
     }
 }

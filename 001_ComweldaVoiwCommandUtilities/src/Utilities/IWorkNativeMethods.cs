@@ -1,3 +1,5 @@
+// Stand-in for kernel32's profile-string functions and user32's window functions, which are not
+// here: the INI functions are managed code, the window functions work on a plain window list.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -172,9 +174,6 @@ namespace weldaVo.Utilities
 
         #region windows
 
-        /// <summary>Process id that allows any process to set the foreground window.</summary>
-        public const uint ASFW_ANY = 0xFFFFFFFF;
-
         private class Window
         {
             public IntPtr Handle;
@@ -186,12 +185,6 @@ namespace weldaVo.Utilities
 
         private static readonly List<Window> windows = new List<Window>();
         private static int lastHandle = 0x10000;
-
-        /// <summary>
-        /// The process allowed to set the foreground window by the last successful
-        /// AllowSetForegroundWindow, 0 when none.
-        /// </summary>
-        public static uint ForegroundAllowedProcessId { get; private set; }
 
         /// <summary>
         /// Creates a top-level window of the calling process and thread and returns its handle.
@@ -249,13 +242,8 @@ namespace weldaVo.Utilities
         {
             lock (windows)
             {
-                if (dwProcessId != ASFW_ANY && !windows.Any(w => w.ProcessId == dwProcessId))
-                {
-                    return false;
-                }
+                return windows.Any(w => w.ProcessId == dwProcessId);
             }
-            ForegroundAllowedProcessId = dwProcessId;
-            return true;
         }
 
         #endregion
