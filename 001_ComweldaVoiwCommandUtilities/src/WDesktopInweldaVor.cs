@@ -28,21 +28,21 @@ namespace Com.weldaVo.iwCommandUtilities
             //remove Read-Only, Hidden attribute before saving
             if (FileUtil.FileExists(desktopINIFilePath) == 1)
             {
-                // Clearing Read-Only and Hidden first is needed, since opening a read-only or
-                // hidden file with FileMode.Create fails.
+                // Clearing Read-Only and Hidden first is needed, since rewriting a read-only or
+                // hidden file fails.
                 File.SetAttributes(desktopINIFilePath, FileAttributes.Normal);
             }
 
-            // FileMode.Create truncates any existing file, so earlier sections are discarded and
-            // the file holds only the two-byte BOM before the profile string is written.
-            using (BinaryWriter writer = new BinaryWriter(File.Open(desktopINIFilePath, FileMode.Create)))
-            {
-                //adding unicode prefix 0xFF 0xFE
-                writer.Write((byte)0xFF);
-                // The UTF-16 little-endian BOM makes the profile API keep the file as Unicode;
-                // without it the text would be written in the ANSI code page.
-                writer.Write((byte)0xFE);
-            }
+            // Only a new file is created with the two-byte BOM; an existing file keeps its sections.
+            if (FileUtil.FileExists(desktopINIFilePath) == 0)
+                using (BinaryWriter writer = new BinaryWriter(File.Open(desktopINIFilePath, FileMode.Create)))
+                {
+                    //adding unicode prefix 0xFF 0xFE
+                    writer.Write((byte)0xFF);
+                    // The UTF-16 little-endian BOM makes the profile API keep the file as Unicode;
+                    // without it the text would be written in the ANSI code page.
+                    writer.Write((byte)0xFE);
+                }
 
 
             IWorkNativeMethods.WritePrivateProfileString(altStreamName,

@@ -37,6 +37,9 @@ namespace Com.weldaVo.iwCommandUtilities.Tests
 
             WDesktopInweldaVor.WriteAlternateStream(folder, "Report.docx", "LIB1-1.1");
             Assert.Null(WDesktopInweldaVor.ReadAlternateStream(folder, "Other.docx"));
+
+            WDesktopInweldaVor.WriteAlternateStream(folder, "Other.docx", "LIB1-2.1");
+            Assert.Equal("LIB1-1.1", WDesktopInweldaVor.ReadAlternateStream(folder, "Report.docx")?.ToString());
         }
     }
 }
