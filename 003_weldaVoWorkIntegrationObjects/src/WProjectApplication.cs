@@ -331,10 +331,18 @@ namespace weldaVo.Work.Integration.Objects
                     return res;
                 }
 
-                // Closes the active project with a save prompt, whatever fileName names; true
-                // means the call returned, not that the named file was closed.
-                NativeApplication.FileCloseEx(PjSaveType.pjPromptSave);
-                res = true;
+                // Project closes the active project, so the named one is activated first and
+                // closed with a save prompt; false when no open project has that name.
+                foreach (Project pj in NativeApplication.Projects)
+                {
+                    if (pj != null && string.Compare(pj.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
+                    {
+                        pj.Activate();
+                        NativeApplication.FileCloseEx(PjSaveType.pjPromptSave);
+                        res = true;
+                        break;
+                    }
+                }
             }
             catch (Exception ex)
             {

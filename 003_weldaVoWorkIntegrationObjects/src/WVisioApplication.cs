@@ -367,8 +367,8 @@ namespace weldaVo.Work.Integration.Objects
                 Document doc = GetDocumentByName(fileName);
                 if (doc != null)
                 {
-                    // Unlike the Project version, only the document matching fileName is closed,
-                    // and its COM reference is released right after.
+                    // Only the document matching fileName is closed, and its COM reference is
+                    // released right after.
                     doc.Close();
                     ComUtil.ComRelease(doc);
                     res = true;

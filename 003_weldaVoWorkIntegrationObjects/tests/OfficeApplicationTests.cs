@@ -120,11 +120,11 @@ namespace weldaVo.Work.Integration.Objects.Tests
                 Assert.False(doc.IsReadOnly);
                 Assert.Equal("Plan.mpp", ((MSProject.Window)doc.ActiveWindow).Caption);
                 Assert.Equal(IWorkNativeMethods.FindWindow("JWinproj-WhimperMainClass", null).ToInt32(), doc.ActiveWindowHwnd);
-                // CloseFile closes the active project, whichever name it is given.
+                // CloseFile closes the project it names, not the active one.
                 project.GetOfficeDocument(Path.Combine(folder, "Old.mpp"), false).Activate();
                 Assert.True(project.GetOfficeDocument(Path.Combine(folder, "Old.mpp"), false).IsReadOnly);
                 Assert.True(project.CloseFile(plan));
-                Assert.Equal("Plan.mpp", host.Projects[1].Name);
+                Assert.Equal("Old.mpp", host.Projects[1].Name);
                 Assert.Equal(1, project.GetFileCount(true));
             }
         }
