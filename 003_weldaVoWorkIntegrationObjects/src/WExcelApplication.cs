@@ -130,6 +130,7 @@ namespace weldaVo.Work.Integration.Objects
             // calling Open again.
             if (IsFileOpened(fullName, true, out IWIntegratedDocument openedDoc))
             {
+                (openedDoc as IDisposable)?.Dispose();
                 Log.TraceExit("already opened");
                 return true;
             }
@@ -534,11 +535,12 @@ namespace weldaVo.Work.Integration.Objects
         public override bool PrintoutOpenedFile(string fileName)
         {
             bool ret = false;
+            Workbooks workbooks = null;
 
             try
             {
-                // Workbooks are not released in this loop, unlike in the other scans.
-                foreach (Workbook excelWorkbook in NativeApplication.Workbooks)
+                workbooks = NativeApplication.Workbooks;
+                foreach (Workbook excelWorkbook in workbooks)
                 {
                     if (excelWorkbook != null
                         && string.Compare(excelWorkbook.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
@@ -547,13 +549,19 @@ namespace weldaVo.Work.Integration.Objects
                         // whose full name matches is printed.
                         excelWorkbook.PrintOutEx();
                         ret = true;
+                        ComUtil.ComRelease(excelWorkbook);
                         break;
                     }
+                    ComUtil.ComRelease(excelWorkbook);
                 }
             }
             catch (Exception ex)
             {
                 Log.PublishException(ExceptionType.Error, ex, $"PrintoutOpenedFile");
+            }
+            finally
+            {
+                ComUtil.ComRelease(workbooks);
             }
 
             return ret;
@@ -695,6 +703,7 @@ namespace weldaVo.Work.Integration.Objects
             Log.TraceEnter();
 
             bool ret = false;
+            Workbooks excelWorkbooks = null;
             try
             {
                 // Counting includes protected view windows so a file open only in protected view
@@ -727,7 +736,7 @@ namespace weldaVo.Work.Integration.Objects
                         }
                     }
 
-                    Workbooks excelWorkbooks = NativeApplication.Workbooks;
+                    excelWorkbooks = NativeApplication.Workbooks;
                     if (excelWorkbooks != null)
                     {
                         foreach (Workbook excelWorkbook in excelWorkbooks)
@@ -748,6 +757,8 @@ namespace weldaVo.Work.Integration.Objects
                                         // open and returns false.
                                         if (!integratedDoc.Save(true, ref canceled) || canceled)
                                         {
+                                            (integratedDoc as IDisposable)?.Dispose();
+                                            ComUtil.ComRelease(excelWorkbook);
                                             Log.TraceExit();
                                             return false;
                                         }
@@ -777,6 +788,10 @@ namespace weldaVo.Work.Integration.Objects
             catch (Exception ex)
             {
                 Log.PublishException(ExceptionType.Error, ex, $"CloseFile");
+            }
+            finally
+            {
+                ComUtil.ComRelease(excelWorkbooks);
             }
 
             Log.TraceExit();
@@ -967,9 +982,7 @@ namespace weldaVo.Work.Integration.Objects
             }
             finally
             {
-                // activeWorkbook and wbk are the same reference, so ComRelease runs twice on one
-                // workbook.
-                ComUtil.ComRelease(activeWorkbook);
+                // activeWorkbook and wbk are the same reference, so it is released once, as wbk.
                 ComUtil.ComRelease(protectedViewWindow);
                 ComUtil.ComRelease(wbk);
                 ComUtil.ComRelease(workbooks);

@@ -93,7 +93,6 @@ namespace weldaVo.Work.Integration.Objects
       finally
       {
         ComUtil.ComRelease(pres);
-        ComUtil.ComRelease(pres);
       }
 
       Log.TraceExit($"{bRtv}");
@@ -136,12 +135,15 @@ namespace weldaVo.Work.Integration.Objects
         Log.Debug("make powerpoint application foreground");
         SetWindowForeground(pres);
 
-        OleMessageFilter.Revoke();
         bRtv = true;
       }
       catch (Exception ex)
       {
         Log.PublishException(ExceptionType.Error, ex, "Compare");
+      }
+      finally
+      {
+        OleMessageFilter.Revoke();
       }
       return bRtv;
     }
