@@ -51,6 +51,8 @@ Partial Public Class Form1
                     Dim Response As WebResponse = DirectCast(Request.GetResponse, HttpWebResponse)
                     Dim sr As New System.IO.StreamReader(Response.GetResponseStream())
                     Dim responseText As String = sr.ReadToEnd()
+                    sr.Close()
+                    Response.Close()
                     Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
                     Dim json As Object = serializer.Deserialize(Of Object)(responseText)
                     x_auth_token = json("access_token")
@@ -118,35 +120,35 @@ Partial Public Class Form1
                                     Case "container"
                                         ' The container id is always prefixed with the folder's
                                         ' own library db, not the library of the current search.
-                                        search_folder_parameters &= "&container_id=" & db + "!" + search.value
+                                        search_folder_parameters &= "&container_id=" & HttpUtility.UrlEncode(db + "!" + search.value)
                                     Case "comments_fulltext"
-                                        search_folder_parameters &= "&comments=" & search.value
+                                        search_folder_parameters &= "&comments=" & HttpUtility.UrlEncode(search.value)
                                     Case "docnum"
-                                        search_folder_parameters &= "&document_number=" & search.value
+                                        search_folder_parameters &= "&document_number=" & HttpUtility.UrlEncode(search.value)
                                     Case "version"
-                                        search_folder_parameters &= "&document_version=" & search.value
+                                        search_folder_parameters &= "&document_version=" & HttpUtility.UrlEncode(search.value)
                                     Case "create_date_relative"
-                                        search_folder_parameters &= "&create_date=" & search.value
+                                        search_folder_parameters &= "&create_date=" & HttpUtility.UrlEncode(search.value)
                                     Case "create_date_start"
-                                        search_folder_parameters &= "&create_date_from=" & search.value
+                                        search_folder_parameters &= "&create_date_from=" & HttpUtility.UrlEncode(search.value)
                                     Case "create_date_end"
-                                        search_folder_parameters &= "&create_date_to=" & search.value
+                                        search_folder_parameters &= "&create_date_to=" & HttpUtility.UrlEncode(search.value)
                                     Case "edit_date_relative"
-                                        search_folder_parameters &= "&edit_date=" & search.value
+                                        search_folder_parameters &= "&edit_date=" & HttpUtility.UrlEncode(search.value)
                                     Case "edit_date_start"
-                                        search_folder_parameters &= "&edit_date_from=" & search.value
+                                        search_folder_parameters &= "&edit_date_from=" & HttpUtility.UrlEncode(search.value)
                                     Case "edit_date_end"
-                                        search_folder_parameters &= "&edit_date_to=" & search.value
+                                        search_folder_parameters &= "&edit_date_to=" & HttpUtility.UrlEncode(search.value)
                                     Case "emails_only"
                                         search_folder_parameters &= "&email_only=true"
                                     Case "documents_only"
                                         search_folder_parameters &= "&exclude_emails=true"
                                     Case "fulltext"
-                                        search_folder_parameters &= "&anywhere=" & search.value
+                                        search_folder_parameters &= "&anywhere=" & HttpUtility.UrlEncode(search.value)
                                     Case Else
                                         ' Any other profile key is passed through under its own
-                                        ' name, with its value as given.
-                                        search_folder_parameters &= "&" & search.key & "=" & search.value
+                                        ' name, with its value URL-encoded.
+                                        search_folder_parameters &= "&" & search.key & "=" & HttpUtility.UrlEncode(search.value)
                                 End Select
                             Next
 

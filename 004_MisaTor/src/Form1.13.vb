@@ -384,7 +384,6 @@ Partial Public Class Form1
                     txt = txt & "<img src=" & Chr(34) & Path.GetFileName(txtReportLogo.Text) & Chr(34) & " width=" & Chr(34) & txtWidth.Text & Chr(34) & ">"
                 End If
             End If
-    txt = txt & "</body></html>"
     txt = txt & "<BR><HR style=" & Chr(34) & "BORDER-BOTTOM: 0px; BORDER-LEFT: 0px; BACKGROUND-COLOR: #6C6F70; HEIGHT: 20px; COLOR: #6C6F70; BORDER-TOP: 0px; BORDER-RIGHT: 0px" & Chr(34) & "></HR><BR><H1>Table of Contents </H1><BR>"
     txt = txt & "<H2>" & WebUtility.HtmlEncode(title) & "</H2>"
     txt = txt & "<BR><H3>Content </H3><HR style = " & Chr(34) & "BORDER-BOTTOM: 0px; BORDER-LEFT: 0px; BACKGROUND-COLOR: #6C6F70; HEIGHT: 10px; COLOR: #6C6F70; BORDER-TOP: 0px; BORDER-RIGHT: 0px" & Chr(34) & " ></HR>"

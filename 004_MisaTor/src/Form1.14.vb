@@ -81,23 +81,24 @@ Partial Public Class Form1
                 request.Headers("X-Auth-Token") = x_auth_token
 
 
-                Dim response As HttpWebResponse = request.GetResponse()
+                Using response As HttpWebResponse = request.GetResponse()
 
-                TrafficOptimisation(response)
+                    TrafficOptimisation(response)
 
-                Dim body = response.Headers("Content-Disposition")
+                    Dim body = response.Headers("Content-Disposition")
 
-                Dim cd As New System.Net.Mime.ContentDisposition(body)
-
-
-                Dim fs As System.IO.FileStream = System.IO.File.OpenWrite(strFilename)
-                Dim ReceiveStream As System.IO.Stream
-                ReceiveStream = response.GetResponseStream()
+                    Dim cd As New System.Net.Mime.ContentDisposition(body)
 
 
-                ReceiveStream.CopyTo(fs)
+                    Using fs As System.IO.FileStream = System.IO.File.Create(strFilename)
+                        Dim ReceiveStream As System.IO.Stream
+                        ReceiveStream = response.GetResponseStream()
 
-                fs.Close()
+
+                        ReceiveStream.CopyTo(fs)
+
+                    End Using
+                End Using
 
 
                 ' Each successful download pushes token_expiry out by token_expires_seconds from
@@ -213,7 +214,7 @@ Partial Public Class Form1
         Catch ex As Exception
         End Try
 
-        oWrite.Close()
+        If oWrite IsNot Nothing Then oWrite.Close()
 
     End Sub
     ''' <summary>
@@ -414,7 +415,7 @@ Partial Public Class Form1
     ''' Stores the chosen fields as "text^column1" pairs joined by commas, for example
     ''' "author^Author,class^Class". A field containing "," or "^" would split wrongly on load.
     ''' </summary>
-    Private Sub SaveMetadataSettings()
+    Private Function SaveMetadataSettings() As Boolean
         Dim strMeta As String
         strMeta = ""
 
@@ -428,7 +429,7 @@ Partial Public Class Form1
             ' Nothing is saved, not even the flags, until a delimiter is chosen.
             If cboDelimiter.Text = "" Then
                 MsgBox("Please select a field delimiter")
-                Exit Sub
+                Exit Function
             End If
 
             For i = 0 To lvmSelected.Items.Count - 1
@@ -463,6 +464,7 @@ Partial Public Class Form1
             End If
 
             regKey.Close()
+            Return True
 
         Catch ex As Exception
             Dim st As New StackTrace(ex, True)
@@ -474,7 +476,7 @@ Partial Public Class Form1
             WriteExceptionLog("ERROR: in SaveMetadataSettings: Line number " & strline & " : " & ex.Message)
         End Try
 
-    End Sub
+    End Function
     Private Sub LoadMetadataSettings()
         Try
 
@@ -565,8 +567,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub btnSaveMetadata_Click(sender As Object, e As EventArgs) Handles btnSaveMetadata.Click
-        SaveMetadataSettings()
-        MessageBox.Show("Metadata settings saved")
+        If SaveMetadataSettings() Then MessageBox.Show("Metadata settings saved")
     End Sub
     Private Sub tsmSearchExport_Click(sender As Object, e As EventArgs) Handles tsmSearchExport.Click
         ' Commands stay off for the length of the export, because DoEvents during the export lets

@@ -101,7 +101,10 @@ Public Class ExportTests
         Control(form, "chkFolderIDExport").Checked = True
         Control(form, "chkIgnoreDuplicateExports").Checked = True
         Control(form, "cbExportType").Text = "Flat File (No Folders)"
-        Menu(form, "My Favorites/Correspondence")
+        ' Another instance holds the log open: the export goes on without it.
+        Using File.Open(Path.Combine(Environment.GetEnvironmentVariable("Appdata"), "MisaTor", "MisaTorLog.txt"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
+            Menu(form, "My Favorites/Correspondence")
+        End Using
         Assert.Equal({"Board minutes.pdf", "Letter to Acme.docx", "RE- Delivery schedule.eml", "Supply agreement (1001v2).txt", "Supply agreement.txt"}, Written())
         Control(form, "cbExportType").Text = "Workspace Flat File (Folder for each workspace)"
         Control(form, "chkLatestVersionsOnly").Checked = True
@@ -169,7 +172,13 @@ Public Class ExportTests
         Menu(form, "My Favorites/Correspondence", "MarkForExportToolStripMenuItem")
         Control(form, "txtSearch").Text = "Beta"
         Click(form, "btnAddSearchToMarked")
+        ' An attachment exported before, then longer, is replaced whole.
+        Dim attachment = Path.Combine(Root, "Correspondence", "Emails", "RE- Delivery schedule (1004v1) schedule.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(attachment))
+        File.WriteAllText(attachment, New String("x"c, 100))
+        Control(form, "chkAttachments").Checked = True
         Click(form, "btnExportNow")
+        Assert.Equal("Week 1: 100 units" & vbLf & "Week 2: 20 units" & vbLf, File.ReadAllText(attachment))
         Assert.Contains("Correspondence/Emails/RE- Delivery schedule.eml", Written())
         Assert.Contains("Beta Corp - Litigation/Pleadings/Statement of claim.txt", Written())
         Assert.Contains("Export Finished", Progress(form))
@@ -197,6 +206,7 @@ Public Class ExportTests
         Click(form, "btnWorkspaceSearch")
         Click(form, "btnExportSearch")
         Assert.Contains("Beta Corp - Litigation/Pleadings/Statement of claim.txt", Written())
+        Assert.Contains("Beta Corp - Litigation/R&D claims/Statement of claim.txt", Written())
         Assert.All(Written(), Sub(f) Assert.StartsWith("Beta Corp - Litigation/", f))
         form.Close()
     End Sub
