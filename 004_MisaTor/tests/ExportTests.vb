@@ -172,7 +172,7 @@ Public Class ExportTests
         Menu(form, "My Favorites/Correspondence", "MarkForExportToolStripMenuItem")
         Control(form, "txtSearch").Text = "Beta"
         Click(form, "btnAddSearchToMarked")
-        ' An attachment exported before, then longer, is replaced whole.
+        ' A longer file left by an earlier export under the attachment's name is replaced whole.
         Dim attachment = Path.Combine(Root, "Correspondence", "Emails", "RE- Delivery schedule (1004v1) schedule.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(attachment))
         File.WriteAllText(attachment, New String("x"c, 100))
