@@ -272,6 +272,7 @@ Partial Public Class Form1
             key.SetValue("SearchField1", cboSearchField1.Text)
             key.SetValue("SearchField2", cboSearchField2.Text)
             key.SetValue("SearchField3", cboSearchField3.Text)
+            key.Close()
         End If
     End Sub
 
@@ -283,6 +284,7 @@ Partial Public Class Form1
             cboSearchField1.Text = key.GetValue("SearchField1", "")
             cboSearchField2.Text = key.GetValue("SearchField2", "")
             cboSearchField3.Text = key.GetValue("SearchField3", "")
+            key.Close()
         End If
     End Sub
 End Class

@@ -152,7 +152,7 @@ Partial Public Class Form1
         Dim endpoint As String = ""
         Dim restresult As Object
         Try
-            endpoint = customerendpoint & "/libraries/" & libraryid & "/classes?query=" & s & "&limit=250"
+            endpoint = customerendpoint & "/libraries/" & libraryid & "/classes?query=" & HttpUtility.UrlEncode(s) & "&limit=250"
             restresult = RestCall(endpoint, "GET", "")
             ' The list is cleared before the result is checked, so a failed or empty lookup leaves
             ' the combo box with no items. At most 250 ids are loaded per query.
@@ -180,7 +180,7 @@ Partial Public Class Form1
         Dim endpoint As String = ""
         Dim restresult As Object
         Try
-            endpoint = customerendpoint & "/libraries/" & libraryid & "/users?query=" & s & "&limit=250"
+            endpoint = customerendpoint & "/libraries/" & libraryid & "/users?query=" & HttpUtility.UrlEncode(s) & "&limit=250"
             restresult = RestCall(endpoint, "GET", "")
             cbAuthor.Items.Clear()
             If Not restresult Is Nothing Then
@@ -308,6 +308,7 @@ Partial Public Class Form1
                 regKey = My.Computer.Registry.CurrentUser.OpenSubKey(Form1.SOFTWARE_REG_ENTRY, True)
                 If Not regKey Is Nothing Then
                     regKey.SetValue("LastExportLocation", txtExportTo.Text, Microsoft.Win32.RegistryValueKind.String)
+                    regKey.Close()
                 End If
             End If
         Catch ex As Exception
@@ -466,9 +467,11 @@ Partial Public Class Form1
                 If key Is Nothing Then
                     key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\TorneFen\MisaTor\Marked for Export")
                 End If
+                key.Close()
 
                 itemsubkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\TorneFen\MisaTor\Marked for Export\" & itemname)
                 If Not itemsubkey Is Nothing Then
+                    itemsubkey.Close()
                     ' Deleting the old list first keeps its higher numbered values from surviving
                     ' when the new list is shorter; saving 3 items over a list of 5 would
                     ' otherwise leave values 4 and 5 behind.
@@ -506,6 +509,7 @@ Partial Public Class Form1
                 For Each Str In key.GetSubKeyNames()
                     itm = OpenSavedListToolStripMenuItem.DropDown.Items.Add(Str, Nothing, objOpenEvent)
                 Next Str
+                key.Close()
             End If
 
             DeleteSavedListToolStripMenuItem.DropDownItems.Clear()
@@ -515,6 +519,7 @@ Partial Public Class Form1
                 For Each Str In key.GetSubKeyNames()
                     itm = DeleteSavedListToolStripMenuItem.DropDown.Items.Add(Str, Nothing, objDeleteEvent)
                 Next Str
+                key.Close()
             End If
             SaveListToolStripMenuItem.DropDownItems.Clear()
 

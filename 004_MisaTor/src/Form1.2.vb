@@ -23,12 +23,13 @@ Partial Public Class Form1
                 If xmlUrls.NodeType = XmlNodeType.Element Then
                     nodename = xmlUrls.Name.ToLower()
                     If nodename = urlname Then
-                        url = xmlUrls.ReadElementContentAsString()
+                        url = xmlUrls.ReadString()
                     End If
                 End If
             End While
             xmlUrls.Close()
         Catch ex As Exception
+            If xmlUrls IsNot Nothing Then xmlUrls.Close()
             WriteLog(bolLog, "WARNING: Unable to get url for " & urlname)
         End Try
 

@@ -61,7 +61,7 @@ Partial Public Class Form1
                 txtReportLogo.Text = CStr(regKey.GetValue("ReportLogo", ""))
                 ' These defaults apply only when the value is missing under an existing key.
                 txtWidth.Text = CStr(regKey.GetValue("LogoWidth", "300"))
-                txtHighlightColour.Text = CStr(regKey.GetValue("HighlightColour", "00000"))
+                txtHighlightColour.Text = CStr(regKey.GetValue("HighlightColour", "000000"))
                 ' Option Compare Text makes this comparison case-insensitive, so a stored "y" also
                 ' checks the box.
                 If regKey.GetValue("ExportReport", "N") = "Y" Then
@@ -69,8 +69,8 @@ Partial Public Class Form1
                 Else
                     chkExportReport.Checked = False
                 End If
+                regKey.Close()
             End If
-            regKey.Close()
         Catch ex As Exception
             Dim strMessage As String
             Dim st As New StackTrace(ex, True)
@@ -93,7 +93,7 @@ Partial Public Class Form1
 
         Try
             Dim regKey As Microsoft.Win32.RegistryKey
-            regKey = My.Computer.Registry.CurrentUser.OpenSubKey(SOFTWARE_REG_ENTRY, True)
+            regKey = My.Computer.Registry.CurrentUser.CreateSubKey(SOFTWARE_REG_ENTRY)
             If Not regKey Is Nothing Then
                 ' An empty box leaves the stored value as it was rather than clearing it;
                 ' ExportReport, by contrast, is written on every save.

@@ -257,7 +257,7 @@ Partial Public Class Form1
                 If bolweldaVoLogin And bolNRTADMINMember Then
                     If chkDebug.Checked Then WriteLog(True, "DEBUG: Logging back in with admin scope")
                     Logout()
-                    LoginweldaVo("admin")
+                    If Not LoginweldaVo("admin") Then Exit Sub
                     chkSupervisedImport.Enabled = True
                     If rkSupervisedImportMode.GetValue("SupervisedImportMode", "Y").toupper = "Y" Then
                         chkSupervisedImport.Checked = True

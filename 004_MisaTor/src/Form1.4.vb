@@ -44,7 +44,7 @@ Partial Public Class Form1
         Try
 
             'OAuth login (weldaVo 9.x onwards)
-            url = txtServerURL.Text & "/auth/oauth2/authorize?client_id=" & client_id & "&scope=admin&response_type=code&redirect_url=http://localhost/"
+            url = txtServerURL.Text & "/auth/oauth2/authorize?client_id=" & client_id & "&scope=admin&response_type=code&redirect_uri=http://localhost/"
 
             'Create REST request to user security info via server
             straddress = txtServerURL.Text & "/api"
@@ -54,17 +54,33 @@ Partial Public Class Form1
             System.Net.ServicePointManager.Expect100Continue = True
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
 
-            'POST the request
+            'GET the sign-in code, which comes back in the redirect to redirect_uri
             request = HttpWebRequest.CreateHttp(url)
+            request.Method = "GET"
+            request.AllowAutoRedirect = False
+            response = request.GetResponse
+            requestPostData = "grant_type=authorization_code&code=" & HttpUtility.UrlEncode(HttpUtility.ParseQueryString(New Uri(response.Headers("Location")).Query)("code"))
+            requestPostData = requestPostData & "&redirect_uri=http://localhost/&client_id=" & client_id & "&client_secret=" & client_secret
+            response.Close()
+            byteArray = System.Text.Encoding.ASCII.GetBytes(requestPostData)
+
+            'POST the code to the token endpoint
+            request = HttpWebRequest.CreateHttp(txtServerURL.Text & "/auth/oauth2/token")
             request.Method = "POST"
             request.ContentType = "application/x-www-form-urlencoded"
             request.Accept = "*/*"
+            request.ContentLength = byteArray.Length
+            Using dataPtr = request.GetRequestStream
+                dataPtr.Write(byteArray, 0, byteArray.Length)
+            End Using
             response = request.GetResponse
             TrafficOptimisation(response)
 
             'Read response back from server
             dataStream = New StreamReader(response.GetResponseStream(), Encoding.UTF8)
             dataSave = dataStream.ReadToEnd
+            dataStream.Close()
+            response.Close()
 
             'Get x-auth-token
             Dim js As New System.Web.Script.Serialization.JavaScriptSerializer()
@@ -91,6 +107,8 @@ Partial Public Class Form1
             'Read response back from server
             dataStream = New StreamReader(response.GetResponseStream(), Encoding.UTF8)
             dataSave = dataStream.ReadToEnd
+            dataStream.Close()
+            response.Close()
 
             'Get user details
             js = New System.Web.Script.Serialization.JavaScriptSerializer()
@@ -215,6 +233,7 @@ Partial Public Class Form1
 
             ' Read the response data
             ResponseString = New StreamReader(response.GetResponseStream).ReadToEnd()
+            response.Close()
 
             'Get x-auth-token
             Dim js As New System.Web.Script.Serialization.JavaScriptSerializer()
@@ -240,6 +259,7 @@ Partial Public Class Form1
             request.Method = "GET"
             request.Accept = "application/json"
             request.Headers("X-Auth-Token") = x_auth_token
+            response = Nothing
             Try
                 response = request.GetResponse
             Catch ex As WebException
@@ -261,6 +281,8 @@ Partial Public Class Form1
                 'Read response back from server
                 dataStream = New StreamReader(response.GetResponseStream(), Encoding.UTF8)
                 dataSave = dataStream.ReadToEnd
+                dataStream.Close()
+                response.Close()
 
                 'Get user details
                 js = New System.Web.Script.Serialization.JavaScriptSerializer()
@@ -388,6 +410,8 @@ Partial Public Class Form1
             'Read response back from server
             dataStream = New StreamReader(response.GetResponseStream(), Encoding.UTF8)
             dataSave = dataStream.ReadToEnd
+            dataStream.Close()
+            response.Close()
 
             'Get x-auth-token
             Dim js As New System.Web.Script.Serialization.JavaScriptSerializer()
@@ -409,6 +433,8 @@ Partial Public Class Form1
             'Read response back from server
             dataStream = New StreamReader(response.GetResponseStream(), Encoding.UTF8)
             dataSave = dataStream.ReadToEnd
+            dataStream.Close()
+            response.Close()
 
             'Get user details
             Dim rdata As Object

@@ -134,7 +134,7 @@ Partial Public Class Form1
                                 End If
                                 curNode.ImageKey = "workspace"
                                 curNode.SelectedImageKey = "workspace"
-                                If expandsubfolders Then
+                                If expandsubfolders AndAlso curNode.Tag IsNot Nothing Then
                                     ExpandNode(curNode.Tag, curNode, expandsubfolders)
                                 End If
                             ' Items of any other wstype add no node.

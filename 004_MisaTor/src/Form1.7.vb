@@ -162,6 +162,7 @@ Partial Public Class Form1
 
                 If regKey IsNot Nothing Then
                     regKey.SetValue("LastExportLocation", txtExportTo.Text, Microsoft.Win32.RegistryValueKind.String)
+                    regKey.Close()
                 End If
             End If
         Catch ex As Exception

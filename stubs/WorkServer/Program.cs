@@ -329,14 +329,14 @@ class Store
         }
     }
 
-    // The sign-in page's plain stand-in: it signs in its configured user, then redirects with a code,
-    // or, asked with no redirect_uri, answers the tokens at once.
+    // The sign-in page's plain stand-in: it signs in its configured user, then redirects with a code;
+    // like a real server it answers no tokens here, and refuses a request with no redirect_uri.
     R Authorize(Dictionary<string, StringValues> f)
     {
         var user = User(S(D, "signin_user"));
         if (user == null) return OAuthErr(400, "access_denied", "no sign-in user configured");
         string scope = f.TryGetValue("scope", out var s) ? s.ToString() : "user";
-        if (!f.TryGetValue("redirect_uri", out var redirect) || redirect.ToString() == "") return Issue(user, scope);
+        if (!f.TryGetValue("redirect_uri", out var redirect) || redirect.ToString() == "") return OAuthErr(400, "invalid_request", "redirect_uri is missing");
         var code = Guid.NewGuid().ToString("N");
         codes[code] = new Who(user, Eq(scope, "admin") && InGroup(user, "NRTADMIN") ? "admin" : "user");
         var loc = redirect + (redirect.ToString().Contains('?') ? "&" : "?") + "code=" + code;
