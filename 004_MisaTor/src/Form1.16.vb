@@ -181,6 +181,7 @@ Partial Public Class Form1
                                     Else
                                         useFileSizeImportValue = True
                                     End If
+                                    regKey.Close()
                                 End If
                                 Select Case foldertype
                                     Case "folder"
@@ -866,6 +867,8 @@ Partial Public Class Form1
                                                     End Using
                                                 Catch ex As Exception
                                                     Debug.Print(ex.Message)
+                                                    inFileStream.Close()
+                                                    Throw
                                                 End Try
                                             Else
 
@@ -946,6 +949,8 @@ Partial Public Class Form1
 
                                                 objReader = New StreamReader(resp.GetResponseStream, System.Text.Encoding.UTF8)
                                                 strtext = objReader.ReadToEnd()
+                                                objReader.Close()
+                                                resp.Close()
                                                 returnobject = New JavaScriptSerializer().Deserialize(Of Object)(strtext)
                                                 ' A successful call counts as token use, so the
                                                 ' local expiry moves to now plus

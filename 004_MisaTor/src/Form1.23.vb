@@ -229,6 +229,7 @@ Partial Public Class Form1
 
             If IO.File.Exists(sTempFilename) = True Then IO.File.Delete(sTempFilename)
         Catch ex As Exception
+            If IO.File.Exists(sTempFilename) = True Then IO.File.Delete(sTempFilename)
             Dim st As StackTrace = New StackTrace(ex, True)
             ' This needs debug symbols to find ":line ". Without them, IndexOf returns -1 and
             ' the text from index 5 onward is logged.
@@ -385,6 +386,7 @@ Partial Public Class Form1
         Dim folderType As String = txtZipRootFolderType.Text
         Dim szZIPFilePath As String = "\"
 
+        CloseArchive()
         Archive = ArchiveFactory.Open(szArchivePath, New ReaderOptions() With {.Password = txtZIPPassword.Text})
         Select Case Archive.Type
             Case ArchiveType.Zip, ArchiveType.Tar, ArchiveType.SevenZip

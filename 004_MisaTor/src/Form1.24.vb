@@ -144,16 +144,16 @@ Partial Public Class Form1
 
             pbarImport.Maximum = numberfiles
 
+            cancelCalculation = False
+
             calculationThread = New Thread(AddressOf CalculateProgress)
             calculationThread.IsBackground = True
             calculationThread.Start()
 
-            cancelCalculation = False
-
             For Each f In Archive.Entries.Where(Function(entry) entry.IsDirectory = False)
                 Try
                     'only import selected files from the Zip (anything in the selected folder or subdirectories)
-                    If (tvZIPFolders.Nodes(0).Text & zipseparator & f.Key).StartsWith(zipname) Then
+                    If (tvZIPFolders.Nodes(0).Text & zipseparator & f.Key).StartsWith(zipname & zipseparator) Then
                         ' Only entries that match the selected folder advance the bar, so the
                         ' count above has to cover the same set. For example, Value 3 of Maximum
                         ' 12 reports 25 percent.
@@ -170,10 +170,10 @@ Partial Public Class Form1
                         rootfoldertype = txtZipRootFolderType.Text
 
                         ' The extension keeps its dot and comes from the last dot:
-                        ' "report.final.pdf" gives ".pdf" and "report.final". filetype is not
-                        ' reset per entry, so a name without a dot keeps the previous entry's
-                        ' extension.
+                        ' "report.final.pdf" gives ".pdf" and "report.final". A name without a
+                        ' dot has no extension.
                         filenameonly = Path.GetFileName(f.Key)
+                        filetype = ""
                         If filenameonly.Contains(".") = True Then
                             filetype = filenameonly.Substring(filenameonly.LastIndexOf("."))
                             filenameonly = filenameonly.Substring(0, filenameonly.LastIndexOf("."))
@@ -265,10 +265,10 @@ Partial Public Class Form1
 
                             WriteLog(bolLog, "Importing files from nested ZIP " & f.Key)
 
-                            ' The nested archive is given the deepest folder as its parent.
-                            ' bolDelete True makes ImportNestedZip delete the extracted archive
-                            ' itself.
-                            ImportNestedZip(parentfolderid, zipfilename, f.Key, True)
+                            ' The nested archive is given the deepest folder as its parent, so
+                            ' only its own name is added below it. bolDelete True makes
+                            ' ImportNestedZip delete the extracted archive itself.
+                            ImportNestedZip(parentfolderid, zipfilename, Path.GetFileName(f.Key), True)
 
                         Else
                             ' foldername is the last non-empty path segment and is passed to
@@ -438,7 +438,7 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Imports every file of an archive extracted to a temporary file, building folders under
-    ''' startfolderid from the archive's key plus each entry's directory. Archives found inside are
+    ''' startfolderid from the archive's name plus each entry's directory. Archives found inside are
     ''' handled by recursion.
     ''' </summary>
     Private Sub ImportNestedZip(startfolderid As String, zipfile As String, nestedzipname As String, bolDelete As Boolean)
@@ -509,6 +509,7 @@ Partial Public Class Form1
                 currentfolderid = startfolderid
 
                 filenameonly = Path.GetFileName(nf.Key)
+                filetype = ""
                 If filenameonly.Contains(".") = True Then
                     filetype = filenameonly.Substring(filenameonly.LastIndexOf("."))
                     filenameonly = filenameonly.Substring(0, filenameonly.LastIndexOf("."))
@@ -523,9 +524,9 @@ Partial Public Class Form1
                 'set foldertocreate to all the folders above the file in the zip folder
                 If nf.Key.Contains(zipseparator) Then
 
-                ' The nested archive's full key becomes leading folders. For example,
-                ' "Docs/inner.zip" with entry "a/b.pdf" yields folders "Docs", "inner.zip" and "a"
-                ' under startfolderid.
+                ' The nested archive's name becomes the leading folder. For example,
+                ' "inner.zip" with entry "a/b.pdf" yields folders "inner.zip" and "a" under
+                ' startfolderid.
                 foldertocreate = nestedzipname & zipseparator & nf.Key.Substring(0, nf.Key.LastIndexOf(zipseparator))
                 While foldertocreate.Last = zipseparator
                     foldertocreate = foldertocreate.Substring(0, foldertocreate.Length - 1)
@@ -572,7 +573,7 @@ Partial Public Class Form1
 
                     ' The recursion uses the deepest folder of this entry as the parent and
                     ' deletes the extracted archive when done.
-                    ImportNestedZip(createdfolderid, documentextractname, nf.Key, True)
+                    ImportNestedZip(createdfolderid, documentextractname, Path.GetFileName(nf.Key), True)
 
                 Else
 

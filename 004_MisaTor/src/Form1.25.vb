@@ -138,7 +138,8 @@ Partial Public Class Form1
         Dim strParentId As String
         Dim foldertype As String
         Dim listviewitem As ListViewItem
-        ' A node must be selected, because this line runs outside the Try.
+        ' Without a selected node there is nothing to import.
+        If trvPSTFolders.SelectedNode Is Nothing Then Exit Sub
         Dim selectednodetext As String = trvPSTFolders.SelectedNode.Tag
         Dim pstfolder As Redemption.RDOFolder
 
@@ -229,6 +230,9 @@ Partial Public Class Form1
 
             WriteLog(bolLog, "ERROR: in ImportPSTFolders - Main loop (PST Import): Line number " & linenumber & " : " & ex.Message)
             WriteException("ERROR: in ImportPSTFolders - Main loop (PST Import) Line number " & linenumber & " : " & ex.Message, Nothing, Nothing)
+            bolProcessing = False
+            btnStopExport.Visible = False
+            EnableCommands(True)
 
         End Try
 
@@ -428,7 +432,10 @@ Partial Public Class Form1
                         End If
 
                     Catch ex As Exception
-
+                        Me.totalfailedimportededdocs += 1
+                        WriteLog(bolLog, "ERROR: in ImportPSTFolder - Item loop (PST Import): " & ex.Message)
+                        WriteException("ERROR: in ImportPSTFolder - Item loop (PST Import): " & ex.Message, Nothing, Nothing)
+                        If File.Exists(strEmailPath) Then File.Delete(strEmailPath)
                     End Try
 
                     If Not bolProcessing Then

@@ -149,7 +149,8 @@ Public Class ZipPstTests
         Dim form = ImportForm("admin", "My Matters", "Gamma plc - Old Matter")
         Dim target As String = CType(Control(form, "tvMyMatters"), TreeView).SelectedNode.Tag
         Dim letters = "Letters" & Stamp
-        OpenZip(form, MakeZip("mixed.zip", "top.txt", letters & "/a.pdf", letters & "/inner.zip", letters & "/Old/c.txt", "Other/d.txt"))
+        ' A sibling whose name starts with the chosen folder's is left out; NOTES has no extension.
+        OpenZip(form, MakeZip("mixed.zip", "top.txt", letters & "2/e.txt", letters & "/a.pdf", letters & "/NOTES", letters & "/inner.zip", letters & "/Old/c.txt", "Other/d.txt"))
         ' Nested ZIP import is a licensed option: unlicensed it is off and can't be turned on.
         Assert.False(Control(form, "chkNestedZip").Enabled Or Control(form, "chkNestedZip").Checked)
         ClickNode(form, "tvZIPFolders", MouseButtons.Right, "mixed.zip", letters)
@@ -157,6 +158,7 @@ Public Class ZipPstTests
         Assert.Equal({"a.pdf ACROBAT DOC", "inner.zip ZIP DOC"}, Docs(form, target, letters))
         Assert.Equal({"c.txt ANSI DOC"}, Docs(form, target, letters, "Old"))
         Assert.Contains("Number of docs imported from ZIP: 3", Progress(form))
+        Assert.Contains("Number of skipped docs not imported from ZIP: 1", Progress(form))
         form.Close()
     End Sub
 
@@ -169,6 +171,9 @@ Public Class ZipPstTests
         Assert.Equal({"Personal Folders", "Personal Folders\Inbox", "Personal Folders\Inbox\Projects", "Personal Folders\Sent Items"},
                      Paths(Control(form, "trvPSTFolders").Nodes))
         Assert.Empty(Messages)
+        ' With no folder selected the menu does nothing.
+        CType(Control(form, "trvPSTFolders"), TreeView).SelectedNode = Nothing
+        RightClick(Control(form, "trvPSTFolders")).Items("tsmiImportPSTFolders").PerformClick()
         form.Close()
     End Sub
 
@@ -186,6 +191,23 @@ Public Class ZipPstTests
         RightClick(Control(form, "trvPSTFolders")).Items("tsmiImportPSTFolders").PerformClick()
         Assert.Contains("Number of duplicate emails not imported from PST: 3", Progress(form))
         Assert.Equal(2, Docs(form, target, inbox).Length)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PstMessageThatCannotBeSavedCountsAsNotImported()
+        Dim form = ImportForm("admin", "My Matters", "Gamma plc - Old Matter")
+        Dim pst = Path.Combine(Dir, "long.pst")
+        Using zip = ZipArchive.Create()
+            ' A message id too long for a file name: saving the message throws.
+            Dim eml = "Message-ID: <" & New String("x"c, 300) & "@example.com>" & vbCrLf & "Subject: Long id" & vbCrLf & vbCrLf & "body"
+            zip.AddEntry("Long" & Stamp & "/long.eml", New MemoryStream(Text.Encoding.UTF8.GetBytes(eml)), True)
+            zip.SaveTo(pst, CompressionType.Deflate)
+        End Using
+        OpenPst(form, pst)
+        ClickNode(form, "trvPSTFolders", MouseButtons.Right, "Personal Folders", "Long" & Stamp)
+        RightClick(Control(form, "trvPSTFolders")).Items("tsmiImportPSTFolders").PerformClick()
+        Assert.Contains("Total number of emails not imported from PST: 1", Progress(form))
         form.Close()
     End Sub
 
