@@ -98,6 +98,7 @@ Partial Public Class Form1
         Dim workspacefolder As String = ""
         Dim selectedNode As TreeNode
         selectedNode = Me.tvSearch.SelectedNode
+        If selectedNode Is Nothing Then Exit Sub
 
         SaveSettings()
 
@@ -158,6 +159,7 @@ Partial Public Class Form1
                     For Each skey In rkey.GetSubKeyNames
                         mappinglist = LoadFolderMappingsToolStripMenuItem.DropDown.Items.Add(skey, Nothing, hndlerLoadList)
                     Next
+                    rkey.Close()
                 End If
 
                 SaveFolderMappingsToolStripMenuItem.DropDownItems.Clear()
@@ -471,8 +473,8 @@ Partial Public Class Form1
 
     Private Sub cbDocSubClass_Leave(sender As Object, e As EventArgs) Handles cbDocSubClass.Leave
         'tests to see if selected sub class exists
-        If Not ValidateMetadata(False, "classes", Me.cbEmailDocClass.Text, libraryid) Then
-            cbEmailDocClass.Text = ""
+        If Not ValidateMetadata(False, "classes/" & Me.cbDocClass.Text & "/subclasses", Me.cbDocSubClass.Text, libraryid) Then
+            cbDocSubClass.Text = ""
         End If
     End Sub
 

@@ -190,11 +190,20 @@ Partial Public Class ImportTests
     <Fact>
     Public Sub CsvWithTabDelimiterMapsItsColumnsAndImports()
         Dim form = ImportForm()
+        ' The search menu keeps Import from CSV enabled after a new search leaves nothing selected.
+        Dim found As TreeView = Control(form, "tvSearch")
+        Control(form, "TabControl1").SelectedTab = Control(form, "TabBrowse")
+        Control(form, "cbxDatabases").Text = "ACTIVE"
+        Control(form, "btnWorkspaceSearch").PerformClick()
+        CallMember(form, "tvSearch_NodeMouseClick", found, New TreeNodeMouseClickEventArgs(found.Nodes(0), MouseButtons.Right, 1, 0, 0))
+        Control(form, "btnWorkspaceSearch").PerformClick()
+        RightClick(found).Items("ImportFromCSVToolStripMenuItem1").PerformClick()
         Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
         Delimiter = "Tab"
-        LoadCsv(form, {"Title" & vbTab & "File", $"Tabbed {Stamp}" & vbTab & MakeFile("tabbed.txt")}, "name", "<PATHANDFILENAME>")
+        LoadCsv(form, {"Títle" & vbTab & "File+Path", $"Tabbed {Stamp}" & vbTab & MakeFile("tabbed.txt")}, "name", "<PATHANDFILENAME>")
         Assert.Equal("name||;<PATHANDFILENAME>||", Mappings(form))
+        Assert.Equal({"Títle", "File+Path"}, CType(Control(form, "cboFolderMetadataField"), ComboBox).Items.Cast(Of String)())
         Control(form, "TabControl2").SelectedTab = Control(form, "tabCSVFolders")
         Control(form, "rbAddDocsToSameFolder").Checked = True
         Control(form, "btnRunCSVImport").PerformClick()
@@ -265,7 +274,11 @@ Partial Public Class ImportTests
         Control(form, "cbDocSubClass").Text = ""
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {MakeFile("deal " & Stamp & ".txt")})
         Assert.Contains(Progress(form), Function(t) t.StartsWith("Import aborted, required fields not found for doc class CONTRACT"))
+        Control(form, "cbDocSubClass").Text = "BOGUS"
+        CallMember(form, "cbDocSubClass_Leave", form, EventArgs.Empty)
+        Assert.Equal("|EMAIL", Control(form, "cbDocSubClass").Text & "|" & Control(form, "cbEmailDocClass").Text)
         Control(form, "cbDocSubClass").Text = "NDA"
+        CallMember(form, "cbDocSubClass_Leave", form, EventArgs.Empty)
         CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "files", {MakeFile("deal " & Stamp & ".txt")})
         Dim deal = Docs(form, folder.Tag).Single(Function(d) d("name") = "deal " & Stamp)
         Assert.Equal("CONTRACT|NDA|ACME|0001", deal("class") & "|" & deal("subclass") & "|" & deal("custom1") & "|" & deal("custom2"))
