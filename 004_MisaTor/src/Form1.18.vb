@@ -87,6 +87,7 @@ Partial Public Class Form1
                 If MessageBox.Show("Overwrite existing saved list " + sender.text + "?", "Save export list", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                     regKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\TorneFen\MisaTor\Marked for Export\" + sender.text)
                     If regKey Is Nothing = False Then
+                        regKey.Close()
                         ' The key is deleted and then recreated so that no value outlives the new
                         ' list. Overwriting a five-item list with three items would otherwise keep
                         ' values 4 and 5, and reopening the list would show five items.
@@ -139,7 +140,7 @@ Partial Public Class Form1
         Dim intI As Integer
         Dim intFieldCount As Integer = 0
 
-        lvItemMarked = lvMarkedForExport.SelectedItems(0)
+        If lvMarkedForExport.SelectedItems.Count > 0 Then lvItemMarked = lvMarkedForExport.SelectedItems(0)
         If lvItemMarked Is Nothing = False Then
             If lvItemMarked.ImageKey = "search" Then
 
@@ -171,6 +172,7 @@ Partial Public Class Form1
                     Dim fieldname As String
                     Dim search As String
                     For intI = 2 To strArray.Length - 1
+                        If strArray(intI).Contains("=") = False Then Continue For
                         fieldname = strArray(intI).Split("=")(0)
                         search = strArray(intI).Split("=")(1)
                         Select Case fieldname
@@ -256,40 +258,40 @@ Partial Public Class Form1
             lvCSVImportFieldMappings.Items.Clear()
             cboFolderMetadataField.Items.Clear()
             WriteLog(bolLog, "Importing using CSV File " & txtCSVImportFile.Text)
-            Dim csvReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF7)
-            ' An empty delimiter box falls back to a comma.
-            If cboDelimiterImport.Text <> "" Then
-                strDelimiter = cboDelimiterImport.Text
-            End If
-            If strDelimiter = "Tab" Then strDelimiter = vbTab
-            csvReader.Delimiters = New String() {strDelimiter}
-            csvReader.TextFieldType = FileIO.FieldType.Delimited
-            ' Only the first row is read. It supplies the header names, or only the column count
-            ' when the box is unchecked; in that case columns are named 1, 2, 3 by position.
-            Dim fields As String() = csvReader.ReadFields()
-            If chkFirstRowFieldNames.Checked = True Then
-                For Each fieldname In fields
-                    ' Every row gets four cells: source column, mapped field, default value, and
-                    ' identifier or version marker. The menu handlers index cells 1 to 3 by these
-                    ' positions.
-                    lvItem = lvCSVImportFieldMappings.Items.Add(fieldname)
-                    lvItem.SubItems.Add("") 'mapped field
-                    lvItem.SubItems.Add("") 'default value - if any value specified, it is used regardless of csv values and is the start folder per db for container import
-                    lvItem.SubItems.Add("") 'unique identifier
-                    cboFolderMetadataField.Items.Add(fieldname)
-                Next
+            Using csvReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF8)
+                ' An empty delimiter box falls back to a comma.
+                If cboDelimiterImport.Text <> "" Then
+                    strDelimiter = cboDelimiterImport.Text
+                End If
+                If strDelimiter = "Tab" Then strDelimiter = vbTab
+                csvReader.Delimiters = New String() {strDelimiter}
+                csvReader.TextFieldType = FileIO.FieldType.Delimited
+                ' Only the first row is read. It supplies the header names, or only the column count
+                ' when the box is unchecked; in that case columns are named 1, 2, 3 by position.
+                Dim fields As String() = If(csvReader.ReadFields(), New String() {})
+                If chkFirstRowFieldNames.Checked = True Then
+                    For Each fieldname In fields
+                        ' Every row gets four cells: source column, mapped field, default value, and
+                        ' identifier or version marker. The menu handlers index cells 1 to 3 by these
+                        ' positions.
+                        lvItem = lvCSVImportFieldMappings.Items.Add(fieldname)
+                        lvItem.SubItems.Add("") 'mapped field
+                        lvItem.SubItems.Add("") 'default value - if any value specified, it is used regardless of csv values and is the start folder per db for container import
+                        lvItem.SubItems.Add("") 'unique identifier
+                        cboFolderMetadataField.Items.Add(fieldname)
+                    Next
 
-            Else
-                For Each fieldname In fields
-                    intCount = intCount + 1
-                    lvItem = lvCSVImportFieldMappings.Items.Add(intCount.ToString)
-                    lvItem.SubItems.Add("")
-                    lvItem.SubItems.Add("") 'default value - if any value specified, it is used regardless of csv values and is the start folder per db for container import
-                    lvItem.SubItems.Add("") 'unique identifier
-                    cboFolderMetadataField.Items.Add(intCount.ToString)
-                Next
-            End If
-            csvReader.Close()
+                Else
+                    For Each fieldname In fields
+                        intCount = intCount + 1
+                        lvItem = lvCSVImportFieldMappings.Items.Add(intCount.ToString)
+                        lvItem.SubItems.Add("")
+                        lvItem.SubItems.Add("") 'default value - if any value specified, it is used regardless of csv values and is the start folder per db for container import
+                        lvItem.SubItems.Add("") 'unique identifier
+                        cboFolderMetadataField.Items.Add(intCount.ToString)
+                    Next
+                End If
+            End Using
 
         End If
 

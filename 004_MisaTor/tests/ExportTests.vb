@@ -160,6 +160,15 @@ Public Class ExportTests
         Assert.Equal("Acme", Control(form, "txtSearch").Text)
         Assert.Equal("Client (custom1)", Control(form, "cboSearchField1").Text)
         Assert.Equal("ACME", Control(form, "txtSearchField1").Text)
+        ' With nothing selected Edit Search does nothing; a value holding "~" is cut short there.
+        search.Selected = False
+        strip.Items("EditSearchToolStripMenuItem").PerformClick()
+        Control(form, "txtSearchField1").Text = "AC~ME"
+        Click(form, "btnAddSearchToMarked")
+        bounds = marked.Items(marked.Items.Count - 1).Bounds
+        CallMember(form, "lvMarkedForExport_MouseClick", marked, New MouseEventArgs(MouseButtons.Right, 1, bounds.X + 2, bounds.Y + 2, 0))
+        strip.Items("EditSearchToolStripMenuItem").PerformClick()
+        Assert.Equal("AC", Control(form, "txtSearchField1").Text)
         form.Close()
     End Sub
 
