@@ -85,10 +85,10 @@ Partial Public Class Form1
                         strEndpoint = strEndpoint + "&latest=false"
                     End If
                     If workspace_custom1 <> "" Then
-                        strEndpoint = strEndpoint + "&custom1=" + (workspace_custom1)
+                        strEndpoint = strEndpoint + "&custom1=" + System.Web.HttpUtility.UrlEncode(workspace_custom1)
                     End If
                     If workspace_custom2 <> "" Then
-                        strEndpoint = strEndpoint + "&custom2=" + (workspace_custom2)
+                        strEndpoint = strEndpoint + "&custom2=" + System.Web.HttpUtility.UrlEncode(workspace_custom2)
                     End If
 
 
@@ -250,7 +250,7 @@ Partial Public Class Form1
                             strParam = strsearchitems(i).Split("=")(0)
                             strValue = strsearchitems(i).Split("=")(1)
 
-                            strEndpoint = strEndpoint + "&" + strParam + "=" + strValue
+                            strEndpoint = strEndpoint + "&" + strParam + "=" + System.Web.HttpUtility.UrlEncode(strValue)
                         Next
 
                         If nextcursor <> "" Then
@@ -306,8 +306,8 @@ Partial Public Class Form1
 
                         WriteLog(bolLog, "Searching for workspaces using CSV File " + strcustomsearchid)
 
-                        ' The CSV file is decoded as UTF-7.
-                        Dim oReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(strcustomsearchid, System.Text.Encoding.UTF7)
+                        ' The CSV file is decoded as UTF-8.
+                        Dim oReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(strcustomsearchid, System.Text.Encoding.UTF8)
 
                         Dim currentRow As String()
                         Dim intsearchcount As Integer = 0
@@ -358,6 +358,7 @@ Partial Public Class Form1
                                     Else
                                         MessageBox.Show("Database value not found in CSV file")
                                         Me.Cursor = Cursors.Default
+                                        oReader.Close()
                                         Exit Sub
                                     End If
                                 Else
@@ -379,7 +380,7 @@ Partial Public Class Form1
                                     ' Parameters that resolve to an empty string are left out of
                                     ' the query.
                                     If csvdatabase <> "" Then
-                                        strEndpoint = strEndpoint + "&" + strParam + "=" + csvdatabase
+                                        strEndpoint = strEndpoint + "&" + strParam + "=" + System.Web.HttpUtility.UrlEncode(csvdatabase)
                                     End If
 
                                 Next
@@ -431,6 +432,7 @@ Partial Public Class Form1
                             End While
 
                         End While
+                        oReader.Close()
 
 
                         lblSearchCount.Text = "Found: " + tvSearch.Nodes.Count.ToString
@@ -507,6 +509,8 @@ Partial Public Class Form1
             Dim reader As New StreamReader(response.GetResponseStream(), Encoding.UTF8)
             ' jsonstring is reused here to hold the response body.
             jsonstring = reader.ReadToEnd()
+            reader.Close()
+            response.Close()
             Dim jsresult As Object = New JavaScriptSerializer().DeserializeObject(jsonstring)
 
             ' The expiry moves forward only after a successful response, so every successful call

@@ -277,7 +277,7 @@ Partial Public Class Form1
                 ' the first asks only for numbers below the smallest seen so far.
                 Dim documentcount As Integer = 0
 
-                ' Paging ends on an empty page, on cancel, on a page made only of shortcuts, or
+                ' Paging ends on a failed request, an empty page, on cancel, on a page made only of shortcuts, or
                 ' after one page when there is no licence.
                 Do
 
@@ -448,7 +448,7 @@ Partial Public Class Form1
                                                         If ExportDoc(versiondoc, location, bolDuplicateFile, duplicatefound) = True Then
                                                             docexported = True
                                                             exporteddocs = exporteddocs + 1
-                                                            totalsize += document("size")
+                                                            totalsize += versiondoc("size")
                                                         Else
                                                             If bolDuplicateFile = True Then
                                                                 duplicatefound = False
@@ -475,6 +475,9 @@ Partial Public Class Form1
                                                     End If
                                                 Next
                                             End If
+                                        Else
+                                            faileddocs = faileddocs + 1
+                                            WriteException("ERROR: Export failed for document: " + document("id"))
                                         End If
                                     End If
                                 End If
@@ -489,7 +492,7 @@ Partial Public Class Form1
                         End If
                     End If
 
-                Loop Until documents.length = 0 Or bolProcessing = False Or shortcutcounter = documents.length Or (bolLicensedExport = False And bolLicensedExportPro = False)
+                Loop Until documents Is Nothing OrElse (documents.length = 0 Or bolProcessing = False Or shortcutcounter = documents.length Or (bolLicensedExport = False And bolLicensedExportPro = False))
 
 
             End If

@@ -47,7 +47,7 @@ Partial Public Class Form1
 				'a exported workspaces should be exported to there own folders otherwise inside the workspace folders
 				If foldertype = "workspace" Then
 					'check if the workspace is already at the root, if it is then don't modify the savepath
-					If savepath.EndsWith("\" & foldername) Then
+					If savepath.EndsWith("\" & CheckName(foldername)) Then
 						'if savepath already ends with foldername, then we don't need to do anything
 						savepath = savepath
 					Else
@@ -192,10 +192,12 @@ Partial Public Class Form1
 							If foldertype = "category" Then
 								url = "/libraries/" & repositoryid & "/users/" & userid & "/my-matters/categories/" & folderid & "/children"
 								resultObj = RestCall(url, "GET", "")
-								resultObj = resultObj("data")
-								If resultObj.length = 0 Then
-									bolExport = False
-									WriteLog(bolLog, "Skipping empty folder")
+								If resultObj Is Nothing = False Then
+									resultObj = resultObj("data")
+									If resultObj.length = 0 Then
+										bolExport = False
+										WriteLog(bolLog, "Skipping empty folder")
+									End If
 								End If
 							Else
 								'other folder types can use document counts
@@ -222,6 +224,9 @@ Partial Public Class Form1
 							bolIsLongFolderPath = False
 						Else
 							If Len(savepath) > 240 Then
+								' A workspace's own path is the long one, so its Extra folder goes
+								' beside it, in the folder it would have been created in.
+								If isworkspace = True Then wsrootpath = exportpath
 								WriteLog(bolLog, "Long folder name detected : " & savepath)
 								WriteLog(bolLog, "Exporting docs to : " & wsrootpath & "\Extra")
 								Try

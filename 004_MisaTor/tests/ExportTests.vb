@@ -78,6 +78,12 @@ Public Class ExportTests
         Assert.Contains("Export Finished", Progress(form))
         Assert.Contains("No export license: Only 10 documents per folder can be export", Progress(form))
         Assert.False(File.Exists(Path.Combine(Root, "index.html")))
+        ' A workspace whose own folder passes 240 characters puts its documents in an Extra folder beside it.
+        Dim longRoot = Directory.CreateDirectory(Path.Combine(Root, New String("x"c, 229 - Root.Length))).FullName
+        Control(form, "txtExportTo").Text = longRoot
+        Menu(form, "My Matters/" & Acme)
+        Assert.True(File.Exists(Path.Combine(longRoot, "Extra", "Bulk note 01.txt")))
+        Assert.False(Directory.Exists(Path.Combine(longRoot, Acme)))
         form.Close()
     End Sub
 
@@ -109,6 +115,14 @@ Public Class ExportTests
         Assert.Contains("Supply agreement.txt", Written(Acme))
         Assert.Contains("Bulk note 01.txt", Written(Acme))
         Assert.Empty(Directory.GetDirectories(Path.Combine(Root, Acme)))
+        ' A marked search for text with "&" finds one workspace, whose name the sanitiser changes.
+        Control(form, "chkSkipEmptyFolders").Checked = False
+        Control(form, "cbxDatabases").Text = "ARCHIVE"
+        Control(form, "txtSearch").Text = "& Sons"
+        Click(form, "btnAddSearchToMarked")
+        Click(form, "btnExportNow")
+        Assert.Empty(Directory.GetDirectories(Path.Combine(Root, "Delta & Sons- Trusts-Estates")))
+        Assert.False(Directory.Exists(Path.Combine(Root, "Gamma plc - Old Matter")))
         form.Close()
     End Sub
 
@@ -120,6 +134,10 @@ Public Class ExportTests
         ' Versions 1 and 2 of 1001 (63 + 69 bytes), 1002 (28), 1003 (42) and the e-mail (566).
         Assert.Equal(63.0 + 69 + 28 + 42 + 566, Field(form, "totalsize"))
         Assert.Contains("Number of docs: 5", Progress(form))
+        ' Folder-ID export lists version 1 of 1001, then fetches all its versions: 63 + 63 + 69.
+        Control(form, "chkFolderIDExport").Checked = True
+        Menu(form, "My Favorites/Correspondence", "CalculateSizeToolStripMenuItem")
+        Assert.Equal(63.0 + 63 + 69 + 28 + 42 + 566, Field(form, "totalsize"))
         form.Close()
     End Sub
 
