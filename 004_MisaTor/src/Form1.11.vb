@@ -277,8 +277,8 @@ Partial Public Class Form1
                 ' the first asks only for numbers below the smallest seen so far.
                 Dim documentcount As Integer = 0
 
-                ' Paging ends on a failed request, an empty page, on cancel, on a page made only of shortcuts, or
-                ' after one page when there is no licence.
+                ' Paging ends on a failed request, an empty page, on cancel, on a page made only of
+                ' shortcuts, or after one page when there is no licence.
                 Do
 
 
