@@ -38,7 +38,7 @@ Partial Public Class Form1
                 If File.Exists(txtCSVImportFile.Text) Then
                     If cboDelimiterImport.Text <> "" Then delimiter = cboDelimiterImport.Text
                     If delimiter = "Tab" Then delimiter = vbTab
-                    Dim parser As New FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF7)
+                    Dim parser As New FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF8)
                     parser.Delimiters = New String() {delimiter}
                     parser.TextFieldType = FileIO.FieldType.Delimited
                     parser.HasFieldsEnclosedInQuotes = True
@@ -48,6 +48,7 @@ Partial Public Class Form1
                     Else
                         totalrecords = (IO.File.ReadAllLines(txtCSVImportFile.Text).Length)
                     End If
+                    parser.Close()
                     For row As Integer = 0 To lvCSVImportFieldMappings.Items.Count - 1
                         ' The mapping row index is also used as the CSV column index, so the
                         ' mapping list must be in the same order as the file's columns. Column 3
@@ -178,6 +179,12 @@ Partial Public Class Form1
             'Read In Data and fill datatable
             While Not parser.EndOfData
                 currentRow = parser.ReadFields
+                ' Without a header row the first row sets the columns, named Column1, Column2, ...
+                If dt.Columns.Count = 0 Then
+                    For c As Integer = 0 To currentRow.Count - 1
+                        dt.Columns.Add(New DataColumn("", If(c = versionfield, GetType(Integer), GetType(String))))
+                    Next
+                End If
                 Dim newDataRow As DataRow = dt.NewRow
                 For k As Integer = 0 To currentRow.Length - 1
                     ' Values are trimmed, so " A" and "A" count as the same id in the duplicate
@@ -236,8 +243,10 @@ Partial Public Class Form1
                                 id = result("document_number")
                             Else
                                 ' A first row for which ProcessCSVRow returns Nothing does not
-                                ' count toward the licence limit.
+                                ' count toward the licence limit, and the next row of its id is
+                                ' taken as the first row.
                                 totalrows -= 1
+                                lastversionid = ""
                             End If
                         Else
                             result = ProcessCSVRow(testlinearr, csvfilenamefieldnumber, csvfoldermapfieldnumber, bolTest, 1, id, row.ItemArray(versionfield), typefield)
@@ -361,7 +370,7 @@ Partial Public Class Form1
                     If cboDelimiterImport.Text <> "" Then delimiter = cboDelimiterImport.Text
                     If delimiter = "Tab" Then delimiter = vbTab
                     WriteLog(bolLog, "CSV Import delimiter = " & delimiter)
-                    Dim parser As New FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF7)
+                    Dim parser As New FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF8)
                     parser.Delimiters = New String() {delimiter}
                     parser.TextFieldType = FileIO.FieldType.Delimited
                     If chkFirstRowFieldNames.Checked = True Then
@@ -448,6 +457,7 @@ Partial Public Class Form1
                             System.Windows.Forms.Application.DoEvents()
                         End While
                     End If
+                    parser.Close()
                 End If
                 sw.Stop()
 

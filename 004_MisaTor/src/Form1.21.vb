@@ -241,9 +241,9 @@ Partial Public Class Form1
                         ' Non-database rows become query terms. For example, tags custom1 and
                         ' custom2 with values A and B give "custom1=A&custom2=B".
                         If criteria = "" Then
-                            criteria = item.Tag + "=" + csvfields(i)
+                            criteria = item.Tag + "=" + System.Web.HttpUtility.UrlEncode(csvfields(i))
                         Else
-                            criteria += "&" + item.Tag + "=" + csvfields(i)
+                            criteria += "&" + item.Tag + "=" + System.Web.HttpUtility.UrlEncode(csvfields(i))
 
                         End If
                     End If
@@ -351,7 +351,7 @@ Partial Public Class Form1
                         lvCSVFolderMappings.Items.Clear()
                     End If
                     WriteLog(bolLog, "Extracting unique metadata values " & cboFolderMetadataField.Text & " from CSV file " & txtCSVImportFile.Text)
-                    Dim MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF7)
+                    Dim MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(txtCSVImportFile.Text, System.Text.Encoding.UTF8)
                     If cboDelimiterImport.Text <> "" Then
                         delimit = cboDelimiterImport.Text
                     End If
@@ -368,7 +368,7 @@ Partial Public Class Form1
                         Next
                     Else
                         ' Without a header row the combo text is a 1-based column number, so "3"
-                        ' becomes index 2. Non-numeric text throws into the empty Catch below.
+                        ' becomes index 2. Non-numeric text throws, and the Catch below shows it.
                         columnindex = cboFolderMetadataField.Text
                         columnindex = columnindex - 1
                     End If
@@ -389,6 +389,7 @@ Partial Public Class Form1
                             WriteExceptionLog("ERROR: parsing row :" & MyReader.ErrorLine)
                         End Try
                     End While
+                    MyReader.Close()
                     For i = 0 To arrUnique.Count - 1
                         bolFound = False
                         For Each item In lvCSVFolderMappings.Items
@@ -408,7 +409,7 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
@@ -531,11 +532,13 @@ Partial Public Class Form1
             ' The delimiter is required only for the real run and is stored in the registry before
             ' any other check.
             If cboDelimiterImport.Text = "" Then
+                regSettings.Close()
                 MessageBox.Show("Please select a delimiter for the import")
                 cboDelimiterImport.Focus()
                 Exit Sub
             Else
                 regSettings.SetValue("DelimiterImport", cboDelimiterImport.Text)
+                regSettings.Close()
             End If
             If rbAddDocsToSameFolder.Checked = True And txtWorkspaceFolder.Text = "" Then
                 MessageBox.Show("Please enter a starting folder for this type of import")

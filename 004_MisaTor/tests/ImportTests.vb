@@ -193,12 +193,12 @@ Partial Public Class ImportTests
         Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
         Delimiter = "Tab"
-        LoadCsv(form, {"Title" & vbTab & "File", $"Tabbed {Stamp}" & vbTab & MakeFile("tabbed.txt")}, "name", "<PATHANDFILENAME>")
+        LoadCsv(form, {"Title" & vbTab & "File", $"Tabbed+Plus {Stamp}" & vbTab & MakeFile("tabbed.txt")}, "name", "<PATHANDFILENAME>")
         Assert.Equal("name||;<PATHANDFILENAME>||", Mappings(form))
         Control(form, "TabControl2").SelectedTab = Control(form, "tabCSVFolders")
         Control(form, "rbAddDocsToSameFolder").Checked = True
         Control(form, "btnRunCSVImport").PerformClick()
-        Assert.Contains(Docs(form, folder.Tag), Function(d) d("name") = "Tabbed " & Stamp)
+        Assert.Contains(Docs(form, folder.Tag), Function(d) d("name") = "Tabbed+Plus " & Stamp)
         form.Close()
     End Sub
 
@@ -207,7 +207,7 @@ Partial Public Class ImportTests
         Dim form = ImportForm()
         Dim a = MakeFile("a.txt"), b = MakeFile("b.txt"), c = MakeFile("c.txt")
         Control(form, "TabControl1").SelectedTab = Control(form, "tabImportCSV")
-        LoadCsv(form, {"Title,Client,Kind,File", $"Claim {Stamp},BETA,Pleadings,{a}", $"Note {Stamp},BETA,Notes,{b}", $"Orphan {Stamp},NOPE,Notes,{c}"},
+        LoadCsv(form, {"Title,Client,Kind,File", $"Claim {Stamp},BETA,Pleadings,{a}", $"Note {Stamp},BETA,Notes,{b}", $"Orphan {Stamp},BETA#2,R+D,{c}"},
                 "name", "custom1", "", "<PATHANDFILENAME>")
         CType(Control(form, "lvCSVImportFieldMappings"), ListView).Items(1).Checked = True
         WithInput("ACTIVE", Sub() MappingMenu(form, 0, "AddDatabaseNameToolStripMenuItem"))
@@ -219,6 +219,7 @@ Partial Public Class ImportTests
         Control(form, "btnGetCSVMetadata").PerformClick()
         Dim folders As ListView = Control(form, "lvCSVFolderMappings")
         folders.Items.Cast(Of ListViewItem)().Single(Function(li) li.Text = "Notes").Selected = True
+        Assert.Contains(folders.Items.Cast(Of ListViewItem)(), Function(li) li.Text = "R+D")
         WithInput("<<custom3>> notes " & Stamp, Sub() Control(form, "AssignToFolderToolStripMenuItem").PerformClick())
         CallMember(form, "ctmFolderMappings_Opening", form, New ComponentModel.CancelEventArgs())
         WithInput("map" & Stamp, Sub() Control(form, "SaveFolderMappingsToolStripMenuItem").DropDownItems(0).PerformClick())
@@ -245,7 +246,8 @@ Partial Public Class ImportTests
         Control(form, "chkSupervisedImport").Checked = True
         Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
-        LoadCsv(form, {"Id,Ver,Title,File", $"K{Stamp},2,Plan {Stamp},{MakeFile("v2.txt", "two")}", $"K{Stamp},1,Plan {Stamp},{MakeFile("v1.txt", "one")}"}, "", "", "name", "<PATHANDFILENAME>")
+        LoadCsv(form, {"Id,Ver,Title,File", $"K{Stamp},2,Plan {Stamp},{MakeFile("v2.txt", "two")}", $"K{Stamp},1,Plan {Stamp},{MakeFile("v1.txt", "one")}",
+                       $"M{Stamp},1,Memo {Stamp},{Dir}/missing.txt", $"M{Stamp},2,Memo {Stamp},{MakeFile("m2.txt")}"}, "", "", "name", "<PATHANDFILENAME>")
         MappingMenu(form, 0, "SetUniqueIdentifierFieldToolStripMenuItem")
         MappingMenu(form, 1, "SetVersionFieldToolStripMenuItem")
         Control(form, "TabControl2").SelectedTab = Control(form, "tabCSVFolders")
@@ -254,6 +256,17 @@ Partial Public Class ImportTests
         Dim plan = CType(CallMember(form, "RestCall", "/libraries/ACTIVE/documents?latest=false&name=Plan " & Stamp, "GET", "")("data")("results"), Object())
         Assert.Equal({1, 2}, plan.Select(Function(d) CInt(d("version"))))
         Assert.Single(plan.Select(Function(d) d("document_number")).Distinct())
+        Assert.Contains(Docs(form, folder.Tag), Function(d) d("name") = "Memo " & Stamp)
+        ' Without a header row the columns are mapped by number.
+        File.WriteAllLines(Path.Combine(Dir, "import.csv"), {$"L{Stamp},1,Log {Stamp},{MakeFile("l1.txt")}", $"L{Stamp},2,Log {Stamp},{MakeFile("l2.txt")}"})
+        Control(form, "chkFirstRowFieldNames").Checked = False
+        MappingMenu(form, 0, "SetUniqueIdentifierFieldToolStripMenuItem")
+        MappingMenu(form, 1, "SetVersionFieldToolStripMenuItem")
+        MappingMenu(form, 2, "WeldaVoFieldToolStripMenuItem", "name")
+        MappingMenu(form, 3, "WeldaVoFieldToolStripMenuItem", "<PATHANDFILENAME>")
+        Control(form, "TabControl1").SelectedTab = Control(form, "tabImportCSV")
+        Control(form, "btnRunCSVImport").PerformClick()
+        Assert.Equal({1, 2}, CType(CallMember(form, "RestCall", "/libraries/ACTIVE/documents?latest=false&name=Log " & Stamp, "GET", "")("data")("results"), Object()).Select(Function(d) CInt(d("version"))))
         form.Close()
     End Sub
 
