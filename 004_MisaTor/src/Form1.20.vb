@@ -526,7 +526,7 @@ Partial Public Class Form1
                             End If
 
                             If dicProfileFields.ContainsKey("custom30") Then
-                                AddCSVToProfileParentChild(boltest, "custom30", dicProfileFields.Item("custom30"), dicDefaultProfileFields.Item("custom30"), dicProfileFields.Item("custom30"), dicDefaultProfileFields.Item("custom30"), dicCustomMetadata, jsonresults("database"))
+                                AddCSVToProfileParentChild(boltest, "custom30", dicProfileFields.Item("custom30"), dicDefaultProfileFields.Item("custom30"), dicProfileFields.Item("custom29"), dicDefaultProfileFields.Item("custom29"), dicCustomMetadata, jsonresults("database"))
                             End If
 
                             If boltest = False Then

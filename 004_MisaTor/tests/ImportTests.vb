@@ -193,12 +193,13 @@ Partial Public Class ImportTests
         Dim folder = OpenNode(form, "My Matters", "Acme Ltd - Supply Contract", "Documents", "Import inbox")
         Control(form, "ImportFromCSVToolStripMenuItem").PerformClick()
         Delimiter = "Tab"
-        LoadCsv(form, {"Title" & vbTab & "File", $"Tabbed+Plus {Stamp}" & vbTab & MakeFile("tabbed.txt")}, "name", "<PATHANDFILENAME>")
-        Assert.Equal("name||;<PATHANDFILENAME>||", Mappings(form))
+        LoadCsv(form, {"Title" & vbTab & "File" & vbTab & "Region" & vbTab & "Office", $"Tabbed+Plus {Stamp}" & vbTab & MakeFile("tabbed.txt") & vbTab & "EU" & vbTab & "PAR"},
+                "name", "<PATHANDFILENAME>", "custom29", "custom30")
+        Assert.Equal("name||;<PATHANDFILENAME>||;custom29||;custom30||", Mappings(form))
         Control(form, "TabControl2").SelectedTab = Control(form, "tabCSVFolders")
         Control(form, "rbAddDocsToSameFolder").Checked = True
         Control(form, "btnRunCSVImport").PerformClick()
-        Assert.Contains(Docs(form, folder.Tag), Function(d) d("name") = "Tabbed+Plus " & Stamp)
+        Assert.Equal("EU|PAR", Docs(form, folder.Tag).Where(Function(d) d("name") = "Tabbed+Plus " & Stamp).Select(Function(d) d("custom29") & "|" & d("custom30")).Single())
         form.Close()
     End Sub
 
