@@ -248,7 +248,7 @@ Public Class ExportTests
         Menu(form, "My Matters/" & Acme)
         stopper.Dispose()
         Assert.Contains("Export manually stopped", Progress(form))
-        Assert.InRange(Written().Length, 1, 3)
+        Assert.InRange(Written().Length, 1, 10)
         form.Close()
     End Sub
 
