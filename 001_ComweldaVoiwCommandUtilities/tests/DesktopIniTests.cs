@@ -16,7 +16,7 @@ namespace Com.weldaVo.iwCommandUtilities.Tests
             return folder;
         }
 
-        // Job 27: write a profile string into a folder's desktop.ini section and read it back.
+        // Write a profile string into a folder's desktop.ini section and read it back.
         [Fact]
         public void WrittenProfileIsReadBackFromUnicodeDesktopIni()
         {
