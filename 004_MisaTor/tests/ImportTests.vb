@@ -1,6 +1,6 @@
 Imports System.IO
 
-Partial Public Class ImportTests
+Public Class ImportTests
     ' The server keeps what is imported until it restarts: every run uses new names.
     Private ReadOnly Stamp As String = DateTime.Now.ToString("HHmmssfff")
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "misator-import-" & Stamp)
