@@ -46,19 +46,15 @@ Partial Public Class Form1
 		If parentnode Is Nothing Then
 			exceptioncount += 1
 			tabExceptions.Text = "Exceptions (" & exceptioncount.ToString & ")"
-			Dim nodes As TreeNodeCollection = trvExceptions.Nodes
-			Dim newnode As TreeNode = nodes.Add(msg)
+			Dim newnode As TreeNode = trvExceptions.Nodes.Add(msg)
 			WriteExceptionLog(msg)
-			Dim parentnode2 As TreeNode = newnode
-			parentnode2.ForeColor = c
-			Return parentnode2
+			newnode.ForeColor = c
+			Return newnode
 		Else
-			Dim nodes As TreeNodeCollection = parentnode.Nodes
-			Dim newnode As TreeNode = nodes.Add(msg)
+			Dim newnode As TreeNode = parentnode.Nodes.Add(msg)
 			WriteExceptionLog(vbTab & msg)
-			Dim parentnode2 As TreeNode = newnode
-			parentnode2.ForeColor = c
-			Return parentnode2
+			newnode.ForeColor = c
+			Return newnode
 		End If
 	End Function
 	Public Sub WriteMetadataLine(ByRef strVal As String)
