@@ -48,7 +48,7 @@ Partial Public Class Form1
                         postStream.Write(ByteData, 0, ByteData.Length)
                     End Using
 
-                    Dim Response As WebResponse = DirectCast(Request.GetResponse, HttpWebResponse)
+                    Dim Response As WebResponse = Request.GetResponse
                     Dim sr As New System.IO.StreamReader(Response.GetResponseStream())
                     Dim responseText As String = sr.ReadToEnd()
                     sr.Close()

@@ -244,7 +244,7 @@ Partial Public Class Form1
             token_expires_seconds = json_data("expires_in")
             ' Expiry is counted from the local clock at the moment the response is read. For
             ' example, expires_in 3600 at 10:00:00 gives 11:00:00.
-            token_expiry = DateAdd(DateInterval.Second, CDbl(token_expires_seconds), Now)
+            token_expiry = DateAdd(DateInterval.Second, token_expires_seconds, Now)
 
             'Get the customer details
             Dim straddress As String
