@@ -224,8 +224,8 @@ Partial Public Class Form1
     End Sub
     Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
         Dim strFile As String = ""
-        Dim rkSupervisedImportMode As RegistryKey
-        rkSupervisedImportMode = My.Computer.Registry.CurrentUser.OpenSubKey(SOFTWARE_REG_ENTRY, False)
+        Dim regKey As RegistryKey
+        regKey = My.Computer.Registry.CurrentUser.OpenSubKey(SOFTWARE_REG_ENTRY, False)
 
         If Login() Then
             If chkDebug.Checked Then WriteLog(True, "DEBUG: Logging in completed")
@@ -259,7 +259,7 @@ Partial Public Class Form1
                     Logout()
                     If Not LoginweldaVo("admin") Then Exit Sub
                     chkSupervisedImport.Enabled = True
-                    If rkSupervisedImportMode.GetValue("SupervisedImportMode", "Y").toupper = "Y" Then
+                    If regKey.GetValue("SupervisedImportMode", "Y").toupper = "Y" Then
                         chkSupervisedImport.Checked = True
                     Else
                         chkSupervisedImport.Checked = False
@@ -289,21 +289,21 @@ Partial Public Class Form1
             Catch ex As Exception
 
             End Try
-            cbAuthor.Text = rkSupervisedImportMode.GetValue("DefaultAuthor", "")
+            cbAuthor.Text = regKey.GetValue("DefaultAuthor", "")
             If ValidateMetadata(False, "users", cbAuthor.Text, libraryid) = False Then cbAuthor.Text = ""
-            cbDocClass.Text = rkSupervisedImportMode.GetValue("DefaultDocClass", "")
+            cbDocClass.Text = regKey.GetValue("DefaultDocClass", "")
             If ValidateMetadata(False, "classes", cbDocClass.Text, libraryid) = False Then cbDocClass.Text = ""
             GetDocSubClasses(cbDocClass.Text)
-            cbDocSubClass.Text = rkSupervisedImportMode.GetValue("DefaultDocSubClass", "")
-            cbEmailDocClass.Text = rkSupervisedImportMode.GetValue("DefaultEmailDocClass", "")
+            cbDocSubClass.Text = regKey.GetValue("DefaultDocSubClass", "")
+            cbEmailDocClass.Text = regKey.GetValue("DefaultEmailDocClass", "")
             If ValidateMetadata(False, "classes", cbEmailDocClass.Text, libraryid) = False Then cbEmailDocClass.Text = ""
             If bolLicensedImportPro Then
-                If rkSupervisedImportMode.GetValue("ExportOrphaned", "N") = "Y" Then
+                If regKey.GetValue("ExportOrphaned", "N") = "Y" Then
                     chkOrphaned.Checked = True
                 Else
                     chkOrphaned.Checked = False
                 End If
-                If rkSupervisedImportMode.GetValue("ExportAttachments", "N") = "Y" Then
+                If regKey.GetValue("ExportAttachments", "N") = "Y" Then
                     chkAttachments.Checked = True
                 Else
                     chkAttachments.Checked = False
@@ -315,12 +315,12 @@ Partial Public Class Form1
                 chkAttachments.Enabled = False
             End If
             If bolLicensedImportPro Then
-                If rkSupervisedImportMode.GetValue("ExtractZipFiles", "N").toupper = "Y" Then
+                If regKey.GetValue("ExtractZipFiles", "N").toupper = "Y" Then
                     chkExtractZipFiles.Checked = True
                 Else
                     chkExtractZipFiles.Checked = False
                 End If
-                If rkSupervisedImportMode.GetValue("ImportNestedZip", "N").toupper = "Y" Then
+                If regKey.GetValue("ImportNestedZip", "N").toupper = "Y" Then
                     chkNestedZip.Checked = True
                 Else
                     chkNestedZip.Checked = False
