@@ -27,7 +27,7 @@ Partial Public Class Form1
         Dim results As Object
         Dim bolContinue As Boolean = True
         Dim nextcursor As String = ""
-        Dim bolFoundCursor As Boolean = False
+        Dim bolDuplicateFile As Boolean = False
         Dim ThisDoc As Object
         Dim bolContinueExport As Boolean = True
         Dim item1 As ListViewItem
@@ -143,7 +143,7 @@ Partial Public Class Form1
                                     ' After a success, this loop ends only if ExportDoc clears
                                     ' bolContinueExport. The code here clears it only after the
                                     ' tenth failed attempt.
-                                    If ExportDoc(ThisDoc, exportpath, bolFoundCursor, bolContinueExport, "") Then
+                                    If ExportDoc(ThisDoc, exportpath, bolDuplicateFile, bolContinueExport, "") Then
                                         bolDocExportedOK = True
                                     Else
                                         ' This allows one attempt plus nine retries, ten in total.
