@@ -228,10 +228,10 @@ Partial Public Class Form1
             ' Keeps everything after the first ":line " in the stack trace, which starts with the
             ' line number of the deepest frame; line breaks are stripped so the log entry stays on
             ' one line.
-            Dim message As String = trace.ToString.Substring(trace.ToString.IndexOf(":line ") + 6)
-            message = message.Replace(vbCrLf, "")
-            WriteLog(bolLog, "ERROR: in btnExportNow_Click: Line number " & message & " : " & ex.Message)
-            WriteException("ERROR: in btnExportNow_Click: Line number " & message & " : " & ex.Message, Nothing, Nothing)
+            Dim linenumber As String = trace.ToString.Substring(trace.ToString.IndexOf(":line ") + 6)
+            linenumber = linenumber.Replace(vbCrLf, "")
+            WriteLog(bolLog, "ERROR: in btnExportNow_Click: Line number " & linenumber & " : " & ex.Message)
+            WriteException("ERROR: in btnExportNow_Click: Line number " & linenumber & " : " & ex.Message, Nothing, Nothing)
         End Try
         ' These three lines sit outside the Try, so they run after a normal finish, after Exit Try
         ' and after a caught exception alike.
