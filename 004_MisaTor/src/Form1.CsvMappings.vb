@@ -82,7 +82,7 @@ Partial Public Class Form1
             If sender.text = "Save as new list" Then
                 SaveNewList()
             Else
-                Dim strRegistryKey As String = CStr("Software\TorneFen\MisaTor\Marked for Export\" + sender.text)
+                Dim strRegistryKey As String = "Software\TorneFen\MisaTor\Marked for Export\" + sender.text
 
                 If MessageBox.Show("Overwrite existing saved list " + sender.text + "?", "Save export list", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                     regKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\TorneFen\MisaTor\Marked for Export\" + sender.text)
@@ -155,7 +155,7 @@ Partial Public Class Form1
 
                 txtCSVFile.Text = ""
 
-                strMarkedText = CStr(lvItemMarked.Text)
+                strMarkedText = lvItemMarked.Text
                 ' Search items keep their criteria in the text as "~"-separated name=value
                 ' pairs: first the database, then the search value, then any fields. For example,
                 ' "db=X~search=Y~name_or_description=*abc*~custom1=foo" puts X in the database

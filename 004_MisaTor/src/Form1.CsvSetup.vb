@@ -564,10 +564,10 @@ Partial Public Class Form1
             ' bytes is 1500 MB, which shows as 1.46 GB. Sizes from 1000 to 1023 MB show as under 1
             ' GB.
             If totalsize / 1024 / 1024 < 1000 Then
-                WriteLog(bolLog, "Size of export: " & (Math.Round((CDbl(totalsize.ToString) / 1024 / 1024), 2)).ToString & " MB")
+                WriteLog(bolLog, "Size of export: " & (Math.Round((totalsize / 1024 / 1024), 2)).ToString & " MB")
             Else
                 'show gb if more the 999MB
-                WriteLog(bolLog, "Size of export: " & (Math.Round((CDbl(totalsize.ToString) / 1024 / 1024 / 1024), 2)).ToString & " GB")
+                WriteLog(bolLog, "Size of export: " & (Math.Round((totalsize / 1024 / 1024 / 1024), 2)).ToString & " GB")
             End If
             If bolJustSize = False Then WriteLog(bolLog, "Time for export (s): " & (Math.Round((oProcessWatch.ElapsedMilliseconds / 1000), 3)).ToString)
             If bolJustSize = False Then
@@ -589,10 +589,10 @@ Partial Public Class Form1
                 li = lvProgress.Items.Add("Number of docs: " & totalexporteddocs.ToString)
             End If
             If totalsize / 1024 / 1024 < 1000 Then
-                li = lvProgress.Items.Add("Size of export: " & (Math.Round((CDbl(totalsize.ToString) / 1024 / 1024), 2)).ToString & " MB")
+                li = lvProgress.Items.Add("Size of export: " & (Math.Round((totalsize / 1024 / 1024), 2)).ToString & " MB")
             Else
                 'show gb if more the 999MB
-                li = lvProgress.Items.Add("Size of export: " & (Math.Round((CDbl(totalsize.ToString) / 1024 / 1024 / 1024), 2)).ToString & " GB")
+                li = lvProgress.Items.Add("Size of export: " & (Math.Round((totalsize / 1024 / 1024 / 1024), 2)).ToString & " GB")
             End If
             If bolJustSize = False Then li = lvProgress.Items.Add("Time for export (s): " & (Math.Round((oProcessWatch.ElapsedMilliseconds / 1000), 3)).ToString)
             If bolJustSize = False Then

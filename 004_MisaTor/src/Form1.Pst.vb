@@ -539,7 +539,7 @@ Partial Public Class Form1
             Do
                 ' The progress bar Maximum must be above zero. For example, Value 45 of Maximum
                 ' 180 gives 25.
-                Dim progressPercentage As Integer = CInt((CDbl(pbarImport.Value) / CDbl(pbarImport.Maximum)) * 100)
+                Dim progressPercentage As Integer = CInt((pbarImport.Value / pbarImport.Maximum) * 100)
                 UpdateProgress(progressPercentage, pbarImport.Value, pbarImport.Maximum)
             Loop Until cancelCalculation = True
 

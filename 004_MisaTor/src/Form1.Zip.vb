@@ -427,7 +427,7 @@ Partial Public Class Form1
                     ' When the root is selected, only top-level files are listed. A key starts
                     ' with its own file name only when it has no folder part: "x.pdf" matches,
                     ' "a/x.pdf" does not.
-                    If entry.Key.ToString.StartsWith(Path.GetFileName(entry.Key)) Then
+                    If entry.Key.StartsWith(Path.GetFileName(entry.Key)) Then
 
                         lvZipFiles.Items.Add(itmX)
                     End If
@@ -437,7 +437,7 @@ Partial Public Class Form1
                     ' both sides are compared as "/" paths. For node "docs.zip\a\b" and key
                     ' "a/b/x.pdf", both sides become "docs.zip/a/b/x.pdf", so only files
                     ' sitting directly in that folder are listed.
-                    If (tvZIPFolders.SelectedNode.FullPath & "\" & Path.GetFileName(entry.Key).ToString).Replace("\", "/") = tvZIPFolders.Nodes(0).Text & "/" & entry.Key Then
+                    If (tvZIPFolders.SelectedNode.FullPath & "\" & Path.GetFileName(entry.Key)).Replace("\", "/") = tvZIPFolders.Nodes(0).Text & "/" & entry.Key Then
                         lvZipFiles.Items.Add(itmX)
                     End If
                 End If
