@@ -29,7 +29,7 @@ Partial Public Class Form1
         Dim filenameonly As String
         Dim filetype As String = ""
         Dim zipseparator As String = "\"
-        Dim documentidnumber As String = ""
+        Dim statuscode As String = ""
         Dim lvi As ListViewItem
         Dim createfolderresponsebody As Object = Nothing
         Dim errorstring As String = ""
@@ -275,7 +275,7 @@ Partial Public Class Form1
                             ' ImportFile as the folder name.
                             If parentfolderid IsNot Nothing And foldername <> "" Then
                                 ' !!!NORMAL IMPORT STARTS HERE!!! normal file - so import it
-                                documentidnumber = ""
+                                statuscode = ""
 
                                 If bolProcessing = True Then
 
@@ -283,22 +283,22 @@ Partial Public Class Form1
 
                                     Dim importattempts As Integer = 0
 
-                                    ' The loop ends once documentidnumber holds 200 or 201, or
+                                    ' The loop ends once statuscode holds 200 or 201, or
                                     ' after importretrycount attempts. With a count of 3 there are
                                     ' at most 3 calls, with a 1 second pause before the second and
                                     ' third.
-                                    While documentidnumber <> "201" And documentidnumber <> "200" And importattempts < importretrycount
+                                    While statuscode <> "201" And statuscode <> "200" And importattempts < importretrycount
 
                                         ' An empty status marks the first pass, so there is no
                                         ' pause and no retry message.
-                                        Select Case documentidnumber
+                                        Select Case statuscode
                                             Case "" 'first time through loop
                                             Case Else 'number of failed attempts to import
                                                 Thread.Sleep(1000)
                                                 lvi = lvProgress.Items.Add("Retrying import from ZIP " & filenameonly)
                                                 lvi.EnsureVisible()
                                                 lvi.ForeColor = Color.Red
-                                                WriteLog(bolLog, "Status Code: " & documentidnumber & "...Retrying import from ZIP " & filenameonly)
+                                                WriteLog(bolLog, "Status Code: " & statuscode & "...Retrying import from ZIP " & filenameonly)
                                         End Select
 
                                         importattempts += 1
@@ -307,7 +307,7 @@ Partial Public Class Form1
                                         ' ImportFile. Exit For leaves the whole entry loop, not
                                         ' just the retry loop, so no later entry is imported and
                                         ' this entry's temporary files are not deleted.
-                                        If ImportFile(zipfilename, parentfolderid, "folder", foldername, documentidnumber, "zip", createfolderresponsebody, 0, 0, 0, Nothing, filenameonly) = True Then
+                                        If ImportFile(zipfilename, parentfolderid, "folder", foldername, statuscode, "zip", createfolderresponsebody, 0, 0, 0, Nothing, filenameonly) = True Then
 
                                             'check if there is no import pro license and the document limit has been reached
                                             If totalimporteddocs >= doclimitimportpro And bolLicensedImportPro = False And bolLicensedImport = True Then
@@ -449,7 +449,7 @@ Partial Public Class Form1
         Dim foldername As String
         Dim filetype As String = ""
         Dim filenameonly As String = ""
-        Dim parentfolderid As Object
+        Dim createfolderresult As Object
         Dim createdfolderid As String = ""
         Dim documentidnumber As String = ""
         Dim documentextractname As String
@@ -458,7 +458,7 @@ Partial Public Class Form1
         Dim bolimportfilefromzip As Boolean
         Dim createfolderresponsebody As Object = Nothing
         Dim foldertype As String = "folder"
-        Dim documentnumber As String = ""
+        Dim statuscode As String = ""
         Dim zipfileencrypted As Integer
         Dim extractnameonly As String = ""
 
@@ -546,9 +546,9 @@ Partial Public Class Form1
 
                         ' currentfolderid moves down only on non-empty segments, so the file lands
                         ' in the deepest folder created.
-                        parentfolderid = CreateOrFindFolder(currentfolderid, foldername, foldertype, False, False)
+                        createfolderresult = CreateOrFindFolder(currentfolderid, foldername, foldertype, False, False)
 
-                        createdfolderid = parentfolderid("id")
+                        createdfolderid = createfolderresult("id")
                         currentfolderid = createdfolderid
 
                     End If
@@ -579,7 +579,7 @@ Partial Public Class Form1
 
                     If createdfolderid IsNot Nothing And foldername <> "" Then
                         ' normal file - so import it
-                        documentnumber = ""
+                        statuscode = ""
 
                         If bolProcessing = True Then
 
@@ -587,21 +587,21 @@ Partial Public Class Form1
 
                             Dim importattempts As Integer = 0
 
-                            While documentnumber <> "201" And documentnumber <> "200" And importattempts < importretrycount
+                            While statuscode <> "201" And statuscode <> "200" And importattempts < importretrycount
 
-                                Select Case documentnumber
+                                Select Case statuscode
                                     Case "" 'first time through loop
                                     Case Else 'number of failed attempts to import
                                         Thread.Sleep(1000)
                                         lvi = lvProgress.Items.Add("Retrying import from ZIP " & filenameonly)
                                         lvi.EnsureVisible()
                                         lvi.ForeColor = Color.Red
-                                        WriteLog(bolLog, "Status Code: " & documentnumber & "...Retrying import from ZIP " & filenameonly)
+                                        WriteLog(bolLog, "Status Code: " & statuscode & "...Retrying import from ZIP " & filenameonly)
                                 End Select
 
                                 importattempts += 1
 
-                                bolimportfilefromzip = ImportFile(documentextractname, createdfolderid, "folder", foldername, documentnumber, "zip", createfolderresponsebody, 0, 0, 0, Nothing, filenameonly)
+                                bolimportfilefromzip = ImportFile(documentextractname, createdfolderid, "folder", foldername, statuscode, "zip", createfolderresponsebody, 0, 0, 0, Nothing, filenameonly)
 
                                 If bolimportfilefromzip = True Then
 
