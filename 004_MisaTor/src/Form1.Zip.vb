@@ -27,7 +27,7 @@ Partial Public Class Form1
     Private Sub ImportFromZIP(selectedNode As TreeNode, selecttab As Boolean)
         'This is adding files from select ZIP import for single selected file
         Dim szID As String = ""
-        Dim szWKSID As String = ""
+        Dim szWKSName As String = ""
         Dim szFolderTree As String = ""
 
         Try
@@ -36,14 +36,14 @@ Partial Public Class Form1
 
             ' A root node is taken as the workspace itself and leaves the folder path empty.
             If IsNothing(objNodes.Parent) Then
-                szWKSID = objNodes.Text
+                szWKSName = objNodes.Text
             End If
 
             ' The walk stops at the first workspace ancestor, so levels above it are not part
             ' of the folder path.
             Do While objNodes.Parent IsNot Nothing
                 If objNodes.ImageKey = "workspace" Then
-                    szWKSID = objNodes.Text
+                    szWKSName = objNodes.Text
                     Exit Do
                 End If
                 If szFolderTree = "" Then
@@ -53,7 +53,7 @@ Partial Public Class Form1
                 End If
                 objNodes = objNodes.Parent
                 If objNodes.ImageKey = "workspace" Then
-                    szWKSID = objNodes.Text
+                    szWKSName = objNodes.Text
                 End If
             Loop
 
@@ -72,19 +72,19 @@ Partial Public Class Form1
                 Case "folder"
                     txtZipRootImportID.Text = szID
                     txtZipRootFolderType.Text = "folder"
-                    lblImportZIPLocation.Text = "Importing into " & szWKSID & "\" & szFolderTree
+                    lblImportZIPLocation.Text = "Importing into " & szWKSName & "\" & szFolderTree
                     If selecttab = True Then TabControl1.SelectedTab = TabImportFromZIP
 
                 Case "workspace"
                     txtZipRootImportID.Text = szID
                     txtZipRootFolderType.Text = "workspace"
-                    lblImportZIPLocation.Text = "Importing into " & szWKSID & "\" & szFolderTree
+                    lblImportZIPLocation.Text = "Importing into " & szWKSName & "\" & szFolderTree
                     If selecttab = True Then TabControl1.SelectedTab = TabImportFromZIP
 
                 Case "tab"
                     txtZipRootImportID.Text = szID
                     txtZipRootFolderType.Text = "tab"
-                    lblImportZIPLocation.Text = "Importing into " & szWKSID & "\" & szFolderTree
+                    lblImportZIPLocation.Text = "Importing into " & szWKSName & "\" & szFolderTree
                     If selecttab = True Then TabControl1.SelectedTab = TabImportFromZIP
 
                 Case "subscriptions"

@@ -712,7 +712,7 @@ Partial Public Class Form1
 
 
         Dim selectednodeid As String = ""
-        Dim selectednodedb As String = ""
+        Dim workspacename As String = ""
         Dim foldernodepath As String = ""
         Dim myTreeNode As TreeNode
 
@@ -723,18 +723,18 @@ Partial Public Class Form1
 
             selectednodeid = selectedNode.Tag
 
-            ' For a root node, its own text is used as the database.
+            ' For a root node, its own text is used as the workspace name.
             If IsNothing(myTreeNode.Parent) Then
-                selectednodedb = myTreeNode.Text
+                workspacename = myTreeNode.Text
             End If
 
             ' For workspace W containing A containing B, with B selected, this gives
-            ' foldernodepath "A\B" and selectednodedb "W". A selected workspace exits at once with
+            ' foldernodepath "A\B" and workspacename "W". A selected workspace exits at once with
             ' an empty path.
             Do While myTreeNode.Parent IsNot Nothing
 
                 If myTreeNode.ImageKey = "workspace" Then
-                    selectednodedb = myTreeNode.Text
+                    workspacename = myTreeNode.Text
                     Exit Do
                 Else
 
@@ -747,7 +747,7 @@ Partial Public Class Form1
                     myTreeNode = myTreeNode.Parent
 
                     If myTreeNode.ImageKey = "workspace" Then
-                        selectednodedb = myTreeNode.Text
+                        workspacename = myTreeNode.Text
                     End If
                 End If
 
@@ -771,7 +771,7 @@ Partial Public Class Form1
                     txtPSTRootImportID.Text = selectednodeid
                     txtPSTRootFolderType.Text = "folder"
 
-                    lblImportPSTLocation.Text = "Importing into " & selectednodedb & "\" & foldernodepath
+                    lblImportPSTLocation.Text = "Importing into " & workspacename & "\" & foldernodepath
 
                     If selecttab Then
                         TabControl1.SelectedTab = TabPST
@@ -780,7 +780,7 @@ Partial Public Class Form1
                 Case "workspace"
                     txtPSTRootImportID.Text = selectednodeid
                     txtPSTRootFolderType.Text = "workspace"
-                    lblImportPSTLocation.Text = "Importing into " & selectednodedb & "\" & foldernodepath
+                    lblImportPSTLocation.Text = "Importing into " & workspacename & "\" & foldernodepath
 
                     If selecttab Then
                         TabControl1.SelectedTab = TabPST
@@ -789,7 +789,7 @@ Partial Public Class Form1
                 Case "tab"
                     txtPSTRootImportID.Text = selectednodeid
                     txtPSTRootFolderType.Text = "tab"
-                    lblImportPSTLocation.Text = "Importing into " & selectednodedb & "\" & foldernodepath
+                    lblImportPSTLocation.Text = "Importing into " & workspacename & "\" & foldernodepath
 
                     If selecttab Then
                         TabControl1.SelectedTab = TabPST
