@@ -274,13 +274,13 @@ Partial Public Class Form1
 
         Dim objPstItem As Object
         Dim objEmail As Object
-        Dim strpstentryid As String = ""
-        Dim strpstfolderid As String = ""
+        Dim strnewfolderid As String = ""
+        Dim strnewfoldername As String = ""
         Dim objNewFolder As Object
         Dim strStatusCode As String
 
         Dim doc_metadata As New Dictionary(Of String, String)
-        Dim metadata_collections As Object = Nothing
+        Dim newdoc As Object = Nothing
         Dim strEmailPath As String
 
         Dim pstfile As String
@@ -301,8 +301,8 @@ Partial Public Class Form1
             Else
                 objNewFolder = CreateOrFindFolder(parentfolderid, pstFolder.Name, foldertype, False, True)
             End If
-            strpstentryid = objNewFolder("id")
-            strpstfolderid = objNewFolder("name")
+            strnewfolderid = objNewFolder("id")
+            strnewfoldername = objNewFolder("name")
 
             ' Every folder below the selected one is created with the type "folder", whatever type
             ' the top folder had.
@@ -341,7 +341,7 @@ Partial Public Class Form1
 
                         objEmail.SaveAs(strEmailPath)
 
-                        If strpstentryid IsNot Nothing And strpstfolderid <> "" Then
+                        If strnewfolderid IsNot Nothing And strnewfoldername <> "" Then
                             strStatusCode = ""
 
                             If bolProcessing = True Then
@@ -379,7 +379,7 @@ Partial Public Class Form1
 
                                     ' The loop depends on ImportFile setting strStatusCode. Any
                                     ' code other than 200 or 201 leads to a retry.
-                                    bolfileuploaded = ImportFile(strEmailPath, strpstentryid, "folder", strpstfolderid, strStatusCode, "pst", metadata_collections, 0, 0, 0, doc_metadata, "")
+                                    bolfileuploaded = ImportFile(strEmailPath, strnewfolderid, "folder", strnewfoldername, strStatusCode, "pst", newdoc, 0, 0, 0, doc_metadata, "")
 
                                     ' The limit is checked after every attempt against the count
                                     ' for the whole run, not for this folder. Exit For leaves the
@@ -452,7 +452,7 @@ Partial Public Class Form1
                 For Each subnode In thisnode.Nodes
                     'Recursive calling to import all sub folders.
                     objSubFolder = objPSTStore.GetFolderFromID(subnode.Name)
-                    Me.ImportPSTFolder(objSubFolder, subnode, strpstentryid, foldertype, False)
+                    Me.ImportPSTFolder(objSubFolder, subnode, strnewfolderid, foldertype, False)
 
                     If Not bolProcessing Then
                         Exit For

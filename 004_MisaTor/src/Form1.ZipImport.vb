@@ -31,7 +31,7 @@ Partial Public Class Form1
         Dim zipseparator As String = "\"
         Dim statuscode As String = ""
         Dim lvi As ListViewItem
-        Dim createfolderresponsebody As Object = Nothing
+        Dim newdoc As Object = Nothing
         Dim errorstring As String = ""
         Dim zipfilename As String
 
@@ -307,7 +307,7 @@ Partial Public Class Form1
                                         ' ImportFile. Exit For leaves the whole entry loop, not
                                         ' just the retry loop, so no later entry is imported and
                                         ' this entry's temporary files are not deleted.
-                                        If ImportFile(zipfilename, parentfolderid, "folder", foldername, statuscode, "zip", createfolderresponsebody, 0, 0, 0, Nothing, filenameonly) = True Then
+                                        If ImportFile(zipfilename, parentfolderid, "folder", foldername, statuscode, "zip", newdoc, 0, 0, 0, Nothing, filenameonly) = True Then
 
                                             'check if there is no import pro license and the document limit has been reached
                                             If totalimporteddocs >= doclimitimportpro And bolLicensedImportPro = False And bolLicensedImport = True Then
@@ -456,7 +456,7 @@ Partial Public Class Form1
         Dim extractname As String = ""
         Dim lvi As ListViewItem
         Dim bolimportfilefromzip As Boolean
-        Dim createfolderresponsebody As Object = Nothing
+        Dim newdoc As Object = Nothing
         Dim foldertype As String = "folder"
         Dim statuscode As String = ""
         Dim zipfileencrypted As Integer
@@ -601,7 +601,7 @@ Partial Public Class Form1
 
                                 importattempts += 1
 
-                                bolimportfilefromzip = ImportFile(documentextractname, createdfolderid, "folder", foldername, statuscode, "zip", createfolderresponsebody, 0, 0, 0, Nothing, filenameonly)
+                                bolimportfilefromzip = ImportFile(documentextractname, createdfolderid, "folder", foldername, statuscode, "zip", newdoc, 0, 0, 0, Nothing, filenameonly)
 
                                 If bolimportfilefromzip = True Then
 
