@@ -398,19 +398,19 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Form1_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        Dim refreshtokens As String = ""
-        Dim useridtokens As String = ""
+        Dim serverurlhistory As String = ""
+        Dim useridhistory As String = ""
 
         ' History entries are joined with "|", so {"a", "b"} is stored as "a|b" and an empty list
         ' as "".
         Dim s() As String = txtServerURL.AutoCompleteCustomSource.Cast(Of String).ToArray
         For Each d In s
-            If refreshtokens = "" Then refreshtokens = d Else refreshtokens = refreshtokens & "|" & d
+            If serverurlhistory = "" Then serverurlhistory = d Else serverurlhistory = serverurlhistory & "|" & d
         Next
 
         Dim t() As String = txtweldaVoUserID.AutoCompleteCustomSource.Cast(Of String).ToArray
         For Each u In t
-            If useridtokens = "" Then useridtokens = u Else useridtokens = useridtokens & "|" & u
+            If useridhistory = "" Then useridhistory = u Else useridhistory = useridhistory & "|" & u
         Next
 
         ' Registry errors are ignored so that Logout and the thread shutdown below still run.
@@ -418,8 +418,8 @@ Partial Public Class Form1
             Dim regKey As Microsoft.Win32.RegistryKey
             regKey = My.Computer.Registry.CurrentUser.OpenSubKey(Form1.SOFTWARE_REG_ENTRY, True)
             If Not regKey Is Nothing Then
-                regKey.SetValue("ServerURLHistory", refreshtokens, Microsoft.Win32.RegistryValueKind.String)
-                regKey.SetValue("UserIDHistory", useridtokens, Microsoft.Win32.RegistryValueKind.String)
+                regKey.SetValue("ServerURLHistory", serverurlhistory, Microsoft.Win32.RegistryValueKind.String)
+                regKey.SetValue("UserIDHistory", useridhistory, Microsoft.Win32.RegistryValueKind.String)
             End If
 
         Catch
