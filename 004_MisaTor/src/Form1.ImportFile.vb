@@ -25,7 +25,7 @@ Partial Public Class Form1
         Dim strtext As String
         Dim objReader As StreamReader
         Dim strResponseData As String
-        Dim imgList As Object
+        Dim classobj As Object
         Dim duplicateobj As Object = Nothing
         Dim errNode As TreeNode
         Dim errCount As Integer
@@ -263,16 +263,16 @@ Partial Public Class Form1
                                         ' the combo boxes. The required-field rules therefore
                                         ' follow whatever class will actually be sent.
                                         endpoint = customerendpoint & "/libraries/" & libname & "/classes/" & profilevalues("class")
-                                        imgList = RestCall(endpoint, "GET", "")
-                                        If imgList IsNot Nothing Then
-                                            If imgList.containskey("data") Then
-                                                imgList = imgList.Item("data")
+                                        classobj = RestCall(endpoint, "GET", "")
+                                        If classobj IsNot Nothing Then
+                                            If classobj.containskey("data") Then
+                                                classobj = classobj.Item("data")
                                                 'Check to see if the Sub Class is required but no has not been selected by user
-                                                If imgList.containskey("subclass_required") Then
+                                                If classobj.containskey("subclass_required") Then
                                                     ' A required subclass is taken first from the folder
                                                     ' profile, then from the subclass combo. If neither
                                                     ' has a value the import is abandoned.
-                                                    If imgList("subclass_required") = True Then
+                                                    If classobj("subclass_required") = True Then
                                                         If profilevalues.ContainsKey("subclass") = False Then
                                                             'The default doc class has sub classes assigned to it but not set on the folder level
                                                             'check to see if there is a default set on the database level
@@ -295,8 +295,8 @@ Partial Public Class Form1
                                                 End If
                                                 'Check to see if any required profile fields have not been set
                                                 'This should never be called if you have consitent folder/cabinet/database design
-                                                If imgList.containskey("required_fields") Then
-                                                    imgList = imgList.Item("required_fields")
+                                                If classobj.containskey("required_fields") Then
+                                                    classobj = classobj.Item("required_fields")
                                                     ' Required fields are resolved in this order: a
                                                     ' value already in profilevalues (caller supplied or
                                                     ' defaulted above), then the folder's profile
@@ -305,7 +305,7 @@ Partial Public Class Form1
                                                     ' is logged before the import is abandoned. Required
                                                     ' names other than custom1 to custom12, custom29 and
                                                     ' custom30 are not checked here.
-                                                    For Each reqfield In imgList
+                                                    For Each reqfield In classobj
                                                         If chkDebug.Checked Then
                                                             WriteLog(True, "DEBUG: Required Field " & reqfield)
                                                         End If
@@ -798,10 +798,9 @@ Partial Public Class Form1
                                                 Dim nDataLen As Long
 
 
-                                                ' Despite the name this is UTF-8. The same encoding
-                                                ' must be used for the length count above and for
-                                                ' every write below.
-                                                Dim ascii As Encoding = New UTF8Encoding
+                                                ' The same encoding must be used for the length count
+                                                ' above and for every write below.
+                                                Dim utf8 As Encoding = New UTF8Encoding
                                                 req.ContinueTimeout = -1
                                                 ' With write buffering off, ContentLength must be
                                                 ' set before GetRequestStream and must equal the
@@ -816,7 +815,7 @@ Partial Public Class Form1
                                                 req.Timeout = -1
 
                                                 inFileStream = IO.File.OpenRead(filepath)
-                                                Dim buffer2 = ascii.GetBytes(reqstr.ToString())
+                                                Dim buffer2 = utf8.GetBytes(reqstr.ToString())
                                                 nDataLen = reqstr.Length + inFileStream.Length + Closure.Length
 
 
@@ -838,7 +837,7 @@ Partial Public Class Form1
                                                         ' Encoding the same text again gives the same bytes
                                                         ' that were counted in buffer2, so ContentLength
                                                         ' still matches.
-                                                        Dim buffer3 = ascii.GetBytes(reqstr.ToString())
+                                                        Dim buffer3 = utf8.GetBytes(reqstr.ToString())
 
                                                         dataStream.Write(buffer3, 0, buffer3.Length)
                                                         Dim binaryReader As BinaryReader = New BinaryReader(inFileStream)
@@ -860,7 +859,7 @@ Partial Public Class Form1
                                                             ' the middle of this call.
                                                             Application.DoEvents()
                                                         Loop
-                                                        buffer3 = ascii.GetBytes(Closure)
+                                                        buffer3 = utf8.GetBytes(Closure)
                                                         dataStream.Write(buffer3, 0, buffer3.Length)
                                                         inFileStream.Close()
                                                         binaryReader.Close()
