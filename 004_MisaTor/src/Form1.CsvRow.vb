@@ -15,10 +15,10 @@ Partial Public Class Form1
         Dim strWorkspaceName As String = ""
         Dim strWorkspaceArtifactid As String = ""
         Dim dicCustomMetadata As New Dictionary(Of String, String)
-        Dim Test As Object = Nothing
+        Dim newdoc As Object = Nothing
         Dim treeparent As TreeNode
         Dim strNewFileName As String = ""
-        Dim lvsfolder As ListViewItem
+        Dim mappingrow As ListViewItem
         Dim ofileinfo As FileInfo
 
         Try
@@ -226,19 +226,19 @@ Partial Public Class Form1
                             ' csvfields(i). A mapping list with more rows than the CSV has columns
                             ' throws here, and the row ends in the Catch block.
                             For i = 0 To lvCSVImportFieldMappings.Items.Count - 1
-                                lvsfolder = lvCSVImportFieldMappings.Items(i)
+                                mappingrow = lvCSVImportFieldMappings.Items(i)
                                 ' "<NONE>" rows have no CSV column, and an empty target or
                                 ' "<SKIP>" is ignored.
-                                If lvsfolder.Text <> "<NONE>" Then
-                                    If lvsfolder.SubItems(1).Text <> "" And lvsfolder.SubItems(1).Text <> "<SKIP>" Then
+                                If mappingrow.Text <> "<NONE>" Then
+                                    If mappingrow.SubItems(1).Text <> "" And mappingrow.SubItems(1).Text <> "<SKIP>" Then
                                         ' Every column mapped to "Comments" is merged into one
                                         ' comment, one "header: value" line per column.
-                                        If lvsfolder.SubItems(1).Text = "Comments" Then
+                                        If mappingrow.SubItems(1).Text = "Comments" Then
                                             'read comments to put into comments
                                             If strfullmessage = "" Then
-                                                strfullmessage = lvsfolder.SubItems(0).Text & ": " & csvfields(i)
+                                                strfullmessage = mappingrow.SubItems(0).Text & ": " & csvfields(i)
                                             Else
-                                                strfullmessage += vbNewLine & lvsfolder.SubItems(0).Text & ": " & csvfields(i)
+                                                strfullmessage += vbNewLine & mappingrow.SubItems(0).Text & ": " & csvfields(i)
                                             End If
                                         Else
                                             ' The Tag is the profile key. A duplicate Tag makes
@@ -246,8 +246,8 @@ Partial Public Class Form1
                                             ' always receive the same keys together, so the later
                                             ' default lookups after ContainsKey on
                                             ' dicProfileFields cannot miss.
-                                            dicProfileFields.Add(lvsfolder.Tag, csvfields(i))
-                                            dicDefaultProfileFields.Add(lvsfolder.Tag, lvsfolder.SubItems(2).Text)
+                                            dicProfileFields.Add(mappingrow.Tag, csvfields(i))
+                                            dicDefaultProfileFields.Add(mappingrow.Tag, mappingrow.SubItems(2).Text)
                                         End If
                                     End If
                                 End If
@@ -530,9 +530,9 @@ Partial Public Class Form1
                             End If
 
                             If boltest = False Then
-                                ' Test is assigned only here. Test runs, folders, zips and skipped
+                                ' newdoc is assigned only here. Test runs, folders, zips and skipped
                                 ' rows return Nothing.
-                                Test = CSVImportDoc(strWorkspaceName, jsonresults, strdestinationfolder, strNewFileName, dicCustomMetadata, versionimporttype, docnum, version)
+                                newdoc = CSVImportDoc(strWorkspaceName, jsonresults, strdestinationfolder, strNewFileName, dicCustomMetadata, versionimporttype, docnum, version)
                             End If
 
                         End If
@@ -560,7 +560,7 @@ Partial Public Class Form1
         sseg.EnsureVisible()
         ' Lets the form repaint between rows. Other UI handlers can also run during the batch.
         Application.DoEvents()
-        Return Test
+        Return newdoc
     End Function
 
 End Class
