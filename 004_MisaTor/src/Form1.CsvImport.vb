@@ -140,11 +140,11 @@ Partial Public Class Form1
             ' The key is id and version joined by "|". The first occurrence is kept and each later
             ' one is returned. Example: (A,1),(A,2),(A,1) returns only the third row. The HashSet
             ' compares ordinally, so case matters.
-            Dim arr As String = row.ItemArray(versionidfield).ToString & "|" & row.ItemArray(versionfield).ToString
-            If hashset.Contains(arr) Then
+            Dim key As String = row.ItemArray(versionidfield).ToString & "|" & row.ItemArray(versionfield).ToString
+            If hashset.Contains(key) Then
                 dups.Add(row)
             Else
-                hashset.Add(arr)
+                hashset.Add(key)
             End If
         Next
 
