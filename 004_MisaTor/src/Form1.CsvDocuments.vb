@@ -224,7 +224,7 @@ Partial Public Class Form1
         Dim libraryid As String = ""
         retval = -1
         Try
-            Dim postdata As Object
+            Dim restresult As Object
 
             ' i indexes both the mapping rows and csvfields, so the rows must follow CSV column
             ' order. A checked row past the end of csvfields throws, and retval stays -1.
@@ -251,23 +251,23 @@ Partial Public Class Form1
             Next
             If libraryid = "" Then
                 url = "/workspaces?limit=10&" & criteria
-                postdata = RestCall(url, "GET", "")
+                restresult = RestCall(url, "GET", "")
             Else
                 url = "/libraries/" & libraryid & "/workspaces?paging_mode=standard_cursor&sort_order=asc&total=true&limit=10&" & criteria
-                postdata = RestCall(url, "GET", "")
+                restresult = RestCall(url, "GET", "")
             End If
 
-            If Not postdata Is Nothing Then
-                If postdata.containskey("data") Then
-                    postdata = postdata("data")
-                    If postdata.containskey("results") Then
-                        Select Case postdata("results").length
+            If Not restresult Is Nothing Then
+                If restresult.containskey("data") Then
+                    restresult = restresult("data")
+                    If restresult.containskey("results") Then
+                        Select Case restresult("results").length
                             Case 0
                                 retval = 0
                                 Return Nothing
                             Case 1
                                 retval = 1
-                                Return postdata("results")(0)
+                                Return restresult("results")(0)
                             Case Else
                                 retval = 2
                                 Return Nothing
