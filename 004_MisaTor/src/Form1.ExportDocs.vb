@@ -161,7 +161,7 @@ Partial Public Class Form1
                                 docs = 0
 
                                 ' docs counts position within this batch only; the first exported
-                                ' row of a batch is written at Value3 and the rest at Value2.
+                                ' row of a batch is written at OpenList and the rest at Sibling.
                                 For Each document In documents
 
                                     docs = docs + 1
@@ -207,15 +207,15 @@ Partial Public Class Form1
 
                                             If docs = 1 Then
                                                 If document("wstype") = "email" Then
-                                                    WriteReportRow(reportfilename, AllowedLevelValues.Value3, "✉️ " + document("name") + "." + document("extension"), filelocation)
+                                                    WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "✉️ " + document("name") + "." + document("extension"), filelocation)
                                                 Else
-                                                    WriteReportRow(reportfilename, AllowedLevelValues.Value3, "📄 " + document("name") + "." + document("extension"), filelocation)
+                                                    WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "📄 " + document("name") + "." + document("extension"), filelocation)
                                                 End If
                                             Else
                                                 If document("wstype") = "email" Then
-                                                    WriteReportRow(reportfilename, AllowedLevelValues.Value2, "✉️ " + document("name") + "." + document("extension"), filelocation)
+                                                    WriteReportRow(reportfilename, AllowedLevelValues.Sibling, "✉️ " + document("name") + "." + document("extension"), filelocation)
                                                 Else
-                                                    WriteReportRow(reportfilename, AllowedLevelValues.Value2, "📄 " + document("name") + "." + document("extension"), filelocation)
+                                                    WriteReportRow(reportfilename, AllowedLevelValues.Sibling, "📄 " + document("name") + "." + document("extension"), filelocation)
                                                 End If
                                             End If
                                         Else
@@ -257,7 +257,7 @@ Partial Public Class Form1
                                 ' Closes the batch's list in the report once at least one document
                                 ' was iterated.
                                 If docs > 0 Then
-                                    WriteReportRow(reportfilename, AllowedLevelValues.Value4, "</OL>", "")
+                                    WriteReportRow(reportfilename, AllowedLevelValues.RawHtml, "</OL>", "")
                                 End If
                             Else
                                 autoprocessnext = False

@@ -115,7 +115,7 @@ Partial Public Class Form1
 							ExportItem = lvProgress.Items.Add("Processing workspace " & parentfolderpath)
 							ExportItem.ForeColor = Color.DarkBlue
 							ExportItem.EnsureVisible()
-							WriteReportRow(reportfilename, AllowedLevelValues.Value3, "💼 " & parentfolderpath, "")
+							WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "💼 " & parentfolderpath, "")
 						Case "workspace_shortcut"
 							'reset workspace totals
 							workspaceexporteddocs = 0
@@ -127,7 +127,7 @@ Partial Public Class Form1
 							ExportItem = lvProgress.Items.Add("Processing workspace " & parentfolderpath)
 							ExportItem.ForeColor = Color.DarkBlue
 							ExportItem.EnsureVisible()
-							WriteReportRow(reportfilename, AllowedLevelValues.Value3, "💼 " & parentfolderpath, "")
+							WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "💼 " & parentfolderpath, "")
 						Case "tab"
 							WriteLog(bolLog, "--------------------------------------------------")
 							parentfolderpath = GetFolderPath(folderid)
@@ -342,16 +342,16 @@ Partial Public Class Form1
 										WriteLog(bolLog, subItem("wstype") & " " & subItem("id") & " - " & subItem("name"))
 									End If
 								Next
-								' The first child row is written at Value3 and the rest at Value2;
-								' the Value4 row after the loop is written only if at least one
+								' The first child row is written at OpenList and the rest at Sibling;
+								' the RawHtml row after the loop is written only if at least one
 								' child row was written.
 								Dim intWFItemCount As Integer = 0
 								For Each subItem In resultObj("data")
 									intWFItemCount += 1
 									If intWFItemCount = 1 Then
-										WriteReportRow(reportfilename, AllowedLevelValues.Value3, "📂 " + subItem("name"), "")
+										WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "📂 " + subItem("name"), "")
 									Else
-										WriteReportRow(reportfilename, AllowedLevelValues.Value2, "📂 " + subItem("name"), "")
+										WriteReportRow(reportfilename, AllowedLevelValues.Sibling, "📂 " + subItem("name"), "")
 									End If
 									Select Case subItem("wstype")
 										Case "folder"
@@ -388,7 +388,7 @@ Partial Public Class Form1
 									End If
 								Next
 								If intWFItemCount > 0 Then
-									WriteReportRow(reportfilename, AllowedLevelValues.Value4, "</OL>", "")
+									WriteReportRow(reportfilename, AllowedLevelValues.RawHtml, "</OL>", "")
 								End If
 							End If
 						End If
@@ -416,7 +416,7 @@ Partial Public Class Form1
 						' This closes every report list still open, so each workspace's section
 						' ends with reportindentcount back at zero.
 						Do While reportindentcount > 0
-							WriteReportRow(reportfilename, AllowedLevelValues.Value4, "</OL>", "")
+							WriteReportRow(reportfilename, AllowedLevelValues.RawHtml, "</OL>", "")
 							reportindentcount -= 1
 						Loop
 					End If

@@ -328,9 +328,9 @@ Partial Public Class Form1
             If totalsize / 1024 / 1024 < 1000 Then
                 ' The limit is 1000 MB, which is 1,048,576,000 bytes. For example, 1,572,864 bytes
                 ' prints "1.5 MB", and 2,147,483,648 bytes prints "2 GB".
-                WriteLog(bolLog, "Size of export: " & Math.Round(totalsize.ToString / 1024 / 1024, 2).ToString & " MB")
+                WriteLog(bolLog, "Size of export: " & Math.Round(totalsize / 1024 / 1024, 2).ToString & " MB")
             Else
-                WriteLog(bolLog, "Size of export: " & Math.Round(totalsize.ToString / 1024 / 1024 / 1024, 2).ToString & " GB")
+                WriteLog(bolLog, "Size of export: " & Math.Round(totalsize / 1024 / 1024 / 1024, 2).ToString & " GB")
             End If
 
             ' ElapsedMilliseconds / 1000 is a Double. For example, 12345 ms shows as 12.345 s.
@@ -355,9 +355,9 @@ Partial Public Class Form1
             'convert to MB from B
             'then convert to GB
             If totalsize / 1024 / 1024 < 1000 Then
-                objitem = lvProgress.Items.Add("Size of export: " & Math.Round(totalsize.ToString / 1024 / 1024, 2).ToString & " MB")
+                objitem = lvProgress.Items.Add("Size of export: " & Math.Round(totalsize / 1024 / 1024, 2).ToString & " MB")
             Else
-                objitem = lvProgress.Items.Add("Size of export: " & Math.Round(totalsize.ToString / 1024 / 1024 / 1024, 2).ToString & " GB")
+                objitem = lvProgress.Items.Add("Size of export: " & Math.Round(totalsize / 1024 / 1024 / 1024, 2).ToString & " GB")
             End If
 
             If bolJustSize = False Then objitem = lvProgress.Items.Add("Time for export (s): " & Math.Round(((stwDuration.ElapsedMilliseconds / 1000)), 3).ToString)

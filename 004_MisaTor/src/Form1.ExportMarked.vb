@@ -100,19 +100,19 @@ Partial Public Class Form1
                         targetname = li.Text
                         Select Case li.ImageKey.ToString
                             Case "mymatters"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "🛍️ " & userid, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "🛍️ " & userid, "")
                                 relurl = "/libraries/" & libraryid & "/users/" & userid & "/my-matters/children?limit=" & txtNonDocItemLimit.Text.ToString
                                 ExportContainer(relurl, target)
                             Case "recentmatters"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "🛍️ " & userid, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "🛍️ " & userid, "")
                                 relurl = "/libraries/" & libraryid & "/recent-workspaces?limit=" & txtNonDocItemLimit.Text.ToString
                                 ExportContainer(relurl, target)
                             Case "myfavorites"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️⭐ " & userid, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️⭐ " & userid, "")
                                 relurl = "/libraries/" & libraryid & "/my-favorites/children?limit=" & txtNonDocItemLimit.Text.ToString
                                 ExportContainer(relurl, target)
                             Case "subscriptions"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️🤵 " & userid, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️🤵 " & userid, "")
                                 relurl = "/libraries/" & libraryid & "/users/" & userid & "/my-matters/subscriptions"
                                 ' One call lists the subscribed users; each user's matters are
                                 ' then exported as a separate container.
@@ -123,31 +123,31 @@ Partial Public Class Form1
                                     ExportContainer(relurl, "subscription")
                                 Next
                             Case "subscription"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️🤵 " & userid, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️🤵 " & userid, "")
                                 relurl = "/libraries/" & libraryid & "/users/" & target & "/my-matters/children?limit=" & txtNonDocItemLimit.Text.ToString
                                 ExportContainer(relurl, "subscription")
                             Case "folder", "regular"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️📂 " & targetname, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️📂 " & targetname, "")
                                 ' The two flags passed to ExportFolder differ by kind: folder and
                                 ' regular pass False, True; workspace True, False; searchfolder
                                 ' True, True; tab and category False, False.
                                 ExportFolder(target, targetname, txtExportTo.Text, txtExportTo.Text, False, True, li.ImageKey)
                             Case "search"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️📂 " & targetname, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️📂 " & targetname, "")
                                 ' Searches are identified by the item text, not by the Tag used
                                 ' for the other kinds.
                                 ExportSearch(li.Text)
                             Case "workspace"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️💼 " & targetname, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️💼 " & targetname, "")
                                 ExportFolder(target, targetname, txtExportTo.Text, txtExportTo.Text, True, False, li.ImageKey)
                             Case "searchfolder"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️📂 " & targetname, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️📂 " & targetname, "")
                                 ExportFolder(target, targetname, txtExportTo.Text, txtExportTo.Text, True, True, li.ImageKey)
                             Case "tab"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️📂 " & targetname, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️📂 " & targetname, "")
                                 ExportFolder(target, targetname, txtExportTo.Text, txtExportTo.Text, False, False, li.ImageKey)
                             Case "category"
-                                WriteReportRow(reportfilename, AllowedLevelValues.Value3, "️📂 " & targetname, "")
+                                WriteReportRow(reportfilename, AllowedLevelValues.OpenList, "️📂 " & targetname, "")
                                 ExportFolder(target, targetname, txtExportTo.Text, txtExportTo.Text, False, False, li.ImageKey)
                             ' Items with any other image key are skipped without a report row or
                             ' message.
@@ -183,9 +183,9 @@ Partial Public Class Form1
                 ' Sizes below 1000 MB are shown in MB, larger ones in GB; for example 5,242,880
                 ' bytes shows as 5 MB and 1,572,864,000 bytes (1500 MB) shows as 1.46 GB.
                 If (totalsize / 1024 / 1024) < 1000 Then
-                    WriteLog(bolLog, "Size of export: " & Math.Round(totalsize.ToString / 1024 / 1024, 2).ToString & " MB")
+                    WriteLog(bolLog, "Size of export: " & Math.Round(totalsize / 1024 / 1024, 2).ToString & " MB")
                 Else
-                    WriteLog(bolLog, "Size of export: " & Math.Round(totalsize.ToString / 1024 / 1024 / 1024, 2).ToString & " GB")
+                    WriteLog(bolLog, "Size of export: " & Math.Round(totalsize / 1024 / 1024 / 1024, 2).ToString & " GB")
                 End If
                 If bolJustSize = False Then
                     WriteLog(bolLog, "Time for export (s): " & (Math.Round((timer.ElapsedMilliseconds / 1000), 3)).ToString)
@@ -207,9 +207,9 @@ Partial Public Class Form1
                     li = lvProgress.Items.Add("Number of docs: " & totalexporteddocs.ToString)
                 End If
                 If (totalsize / 1024 / 1024) < 1000 Then
-                    li = lvProgress.Items.Add("Size of export: " & Math.Round(totalsize.ToString / 1024 / 1024, 2).ToString & " MB")
+                    li = lvProgress.Items.Add("Size of export: " & Math.Round(totalsize / 1024 / 1024, 2).ToString & " MB")
                 Else
-                    li = lvProgress.Items.Add("Size of export: " & Math.Round(totalsize.ToString / 1024 / 1024 / 1024, 2).ToString & " GB")
+                    li = lvProgress.Items.Add("Size of export: " & Math.Round(totalsize / 1024 / 1024 / 1024, 2).ToString & " GB")
                 End If
                 If bolJustSize = False Then
                     li = lvProgress.Items.Add("Time for export (s): " & (Math.Round((timer.ElapsedMilliseconds / 1000), 3)).ToString)

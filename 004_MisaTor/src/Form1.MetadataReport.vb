@@ -356,8 +356,8 @@ Partial Public Class Form1
                 End If
             End If
 
-            ' Tracks how many nested lists are open; WriteReportRow raises it for Value3 rows and
-            ' lowers it for Value1 rows.
+            ' Tracks how many nested lists are open; WriteReportRow raises it for OpenList rows and
+            ' lowers it for CloseList rows.
             reportindentcount = 0
 
             If System.IO.File.Exists(txtReportLogo.Text) Then
@@ -396,31 +396,31 @@ Partial Public Class Form1
     Private Sub WriteReportRow(reportfilename As String, level As AllowedLevelValues, displaytext As String, doclink As String)
         Dim txt As String
         If chkExportReport.Checked And bolLicensedExportPro Then
-            ' Value3 opens a nested list before its item and Value1 closes one, so each Value3
-            ' needs a matching Value1 for the lists to balance. Value2 adds a sibling item.
+            ' OpenList opens a nested list before its item and CloseList closes one, so each OpenList
+            ' needs a matching CloseList for the lists to balance. Sibling adds a sibling item.
             Select Case level
-                Case AllowedLevelValues.Value1
+                Case AllowedLevelValues.CloseList
                     If doclink <> "" Then
                         txt = "</OL><LI><a href=" & Chr(34) & WebUtility.HtmlEncode(doclink) & Chr(34) & ">" & WebUtility.HtmlEncode(displaytext) & "</a>"
                     Else
                         txt = "</OL><LI>" & WebUtility.HtmlEncode(displaytext)
                     End If
                     reportindentcount -= 1
-                Case AllowedLevelValues.Value2
+                Case AllowedLevelValues.Sibling
                     If doclink <> "" Then
                         txt = "<LI><a href=" & Chr(34) & WebUtility.HtmlEncode(doclink) & Chr(34) & ">" & WebUtility.HtmlEncode(displaytext) & "</a>"
                     Else
                         txt = "<LI>" & WebUtility.HtmlEncode(displaytext)
                     End If
-                Case AllowedLevelValues.Value3
+                Case AllowedLevelValues.OpenList
                     If doclink <> "" Then
                         txt = "<OL><LI><a href=" & Chr(34) & WebUtility.HtmlEncode(doclink) & Chr(34) & ">" & WebUtility.HtmlEncode(displaytext) & "</a>"
                     Else
                         txt = "<OL><LI>" & WebUtility.HtmlEncode(displaytext)
                     End If
                     reportindentcount += 1
-                Case AllowedLevelValues.Value4
-                    ' Value4 text is written as raw HTML, without the encoding the other levels
+                Case AllowedLevelValues.RawHtml
+                    ' RawHtml text is written as is, without the encoding the other levels
                     ' apply.
                     txt = displaytext
             End Select

@@ -632,17 +632,17 @@ Partial Public Class Form1
 
         reportindentcount = 0
         WriteReportStart(logfilepath, "Test Client/Matter Workspace Name (9999999.9999)")
-        WriteReportRow(logfilepath, AllowedLevelValues.Value3, "Matter Number 1", "")
-        WriteReportRow(logfilepath, AllowedLevelValues.Value3, "Sub Folder 1", "")
-        WriteReportRow(logfilepath, AllowedLevelValues.Value3, "Sub Folder 1.1", "")
-        WriteReportRow(logfilepath, AllowedLevelValues.Value1, "Sub Folder 2", "")
-        WriteReportRow(logfilepath, AllowedLevelValues.Value2, "Sub Folder 3", "")
-        WriteReportRow(logfilepath, AllowedLevelValues.Value2, "Sub Folder 4", "")
-        WriteReportRow(logfilepath, AllowedLevelValues.Value2, "Sub Folder 5", "")
+        WriteReportRow(logfilepath, AllowedLevelValues.OpenList, "Matter Number 1", "")
+        WriteReportRow(logfilepath, AllowedLevelValues.OpenList, "Sub Folder 1", "")
+        WriteReportRow(logfilepath, AllowedLevelValues.OpenList, "Sub Folder 1.1", "")
+        WriteReportRow(logfilepath, AllowedLevelValues.CloseList, "Sub Folder 2", "")
+        WriteReportRow(logfilepath, AllowedLevelValues.Sibling, "Sub Folder 3", "")
+        WriteReportRow(logfilepath, AllowedLevelValues.Sibling, "Sub Folder 4", "")
+        WriteReportRow(logfilepath, AllowedLevelValues.Sibling, "Sub Folder 5", "")
         ' reportindentcount counts open list levels, and one closing tag is written for each
         ' before the report ends.
         Do While reportindentcount > 0
-            WriteReportRow(logfilepath, AllowedLevelValues.Value4, "</OL>", "")
+            WriteReportRow(logfilepath, AllowedLevelValues.RawHtml, "</OL>", "")
             reportindentcount -= 1
         Loop
         WriteReportEnd(logfilepath)
