@@ -57,7 +57,7 @@ namespace weldaVo.Work.Integration.Objects.Tests
         }
 
         [Fact]
-        public void Job23_Excel()
+        public void ExcelFindsCountsPrintsAndClosesWorkbooks()
         {
             var host = new Excel.Application();
             string budget = NewFile("Budget.xlsx"), mail = NewFile("Mail.xlsx");
@@ -84,7 +84,7 @@ namespace weldaVo.Work.Integration.Objects.Tests
         }
 
         [Fact]
-        public void Job24_PowerPoint()
+        public void PowerPointFindsMergesAndClosesPresentations()
         {
             var host = new PowerPoint.Application();
             string deck = NewFile("Deck.pptx"), revised = NewFile("Deck2.pptx"), attachment = NewFile("Attachment.pptx");
@@ -105,7 +105,7 @@ namespace weldaVo.Work.Integration.Objects.Tests
         }
 
         [Fact]
-        public void Job25_Project()
+        public void ProjectWrapsActiveProjectAndClosesTheNamedOne()
         {
             var host = new MSProject.Application();
             string plan = NewFile("Plan.mpp");
@@ -130,7 +130,7 @@ namespace weldaVo.Work.Integration.Objects.Tests
         }
 
         [Fact]
-        public void Job26_Visio()
+        public void VisioFindsPrintsAndClosesDocuments()
         {
             var host = new Visio.Application();
             string flow = NewFile("Flow.vsdx");
