@@ -1,5 +1,4 @@
 using Com.weldaVo.iwCommandUtilities;
-using ecDotNet;
 using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;
 using Microsoft.Win32;

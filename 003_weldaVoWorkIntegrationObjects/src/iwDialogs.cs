@@ -45,8 +45,3 @@ namespace weldaVo.iwObjects
         }
     }
 }
-
-// The PowerPoint application object imports this namespace; nothing of it is used.
-namespace ecDotNet
-{
-}
