@@ -664,7 +664,7 @@ namespace weldaVo.Work.Integration.Objects
     {
       string subKey = @"Software\Microsoft\Office\" + NativeApplication.Version +
                       @"\PowerPoint\File MRU";
-      using (var regKey = IWorkRegistry.CurrentUser.Invoke().OpenSubKey(subKey, false))
+      using (var regKey = IWorkRegistry.CurrentUser().OpenSubKey(subKey, false))
       {
         // Returns 50 when the key is missing, the value is absent, or it does not parse as an
         // integer; for example, a stored "25" gives 25.
