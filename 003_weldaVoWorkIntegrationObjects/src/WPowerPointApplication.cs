@@ -203,7 +203,7 @@ namespace weldaVo.Work.Integration.Objects
             var pres = ptWin?.Presentation;
             if (pres != null && string.Compare(pres.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
             {
-              integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+              integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
               return true;
             }
           }
@@ -214,7 +214,7 @@ namespace weldaVo.Work.Integration.Objects
         {
           if (pres != null && string.Compare(pres.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
           {
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
         }
@@ -263,7 +263,7 @@ namespace weldaVo.Work.Integration.Objects
             // With validateSourceFileOpened false, a path match alone is not accepted; the loop
             // moves on so only the profile ID check below can return true.
             if (!validateSourceFileOpened) { continue; }
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
           // Even when no stored path matches, the file can still count as open when the document
@@ -271,7 +271,7 @@ namespace weldaVo.Work.Integration.Objects
           if (WDocumentManager.IsWorkSiteDocument(pres.FullName, out var wDoc) &&
               wDoc.HasSameID(wSource.DocumentProfile))
           {
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
         }
@@ -281,13 +281,13 @@ namespace weldaVo.Work.Integration.Objects
           if (FoundOpenedDriveFile(wSource, pres))
           {
             if (!validateSourceFileOpened) { continue; }
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
           if (WDocumentManager.IsWorkSiteDocument(pres.FullName, out var wDoc) &&
               wDoc.HasSameID(wSource.DocumentProfile))
           {
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
         }
@@ -372,7 +372,7 @@ namespace weldaVo.Work.Integration.Objects
         {
           if (pres != null && string.Compare(pres.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
           {
-            return WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWOfficeDocument;
+            return WPowerPointDocument.CreateInstance(pres, NativeApplication);
           }
         }
         if (includeProtectedFile)
@@ -382,7 +382,7 @@ namespace weldaVo.Work.Integration.Objects
             var pres = ptWin?.Presentation;
             if (pres != null && string.Compare(pres.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
             {
-              return WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWOfficeDocument;
+              return WPowerPointDocument.CreateInstance(pres, NativeApplication);
             }
           }
         }
@@ -415,7 +415,7 @@ namespace weldaVo.Work.Integration.Objects
               {
                 // The result is created with COM release, so disposing the returned document
                 // releases its presentation reference.
-                return WPowerPointDocument.CreateComReleaseInstance(ptWin.Presentation, NativeApplication) as IWOfficeDocument;
+                return WPowerPointDocument.CreateComReleaseInstance(ptWin.Presentation, NativeApplication);
               }
             }
           }
@@ -425,7 +425,7 @@ namespace weldaVo.Work.Integration.Objects
             // no presentation is returned from this block.
             if (NativeApplication?.Windows.Count > 0)
             {
-              return WPowerPointDocument.CreateComReleaseInstance(NativeApplication.ActivePresentation, NativeApplication) as IWOfficeDocument;
+              return WPowerPointDocument.CreateComReleaseInstance(NativeApplication.ActivePresentation, NativeApplication);
             }
           }
         }
@@ -450,7 +450,7 @@ namespace weldaVo.Work.Integration.Objects
             // Fallback when the active-presentation path fails: takes the last item of the
             // collection, which is one-based, so index Count is the final entry. This instance is
             // created without COM release, unlike the active-document result above.
-            return WPowerPointDocument.CreateInstance(presentations[presentations.Count], NativeApplication) as IWOfficeDocument;
+            return WPowerPointDocument.CreateInstance(presentations[presentations.Count], NativeApplication);
           }
         }
         catch (COMException comEx)

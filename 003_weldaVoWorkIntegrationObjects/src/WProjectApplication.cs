@@ -104,7 +104,7 @@ namespace weldaVo.Work.Integration.Objects
                 {
                     if (pj != null && string.Compare(pj.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
                     {
-                        integratedDoc = WProjectDocument.CreateInstance(pj, NativeApplication) as IWIntegratedDocument;
+                        integratedDoc = WProjectDocument.CreateInstance(pj, NativeApplication);
                         return true;
                     }
                 }
@@ -154,12 +154,12 @@ namespace weldaVo.Work.Integration.Objects
                         // project is not tried against the ID fallback below.
                         if (!validateSourceFileOpened) continue;
 
-                        integratedDoc = WProjectDocument.CreateInstance(pj, NativeApplication) as IWIntegratedDocument;
+                        integratedDoc = WProjectDocument.CreateInstance(pj, NativeApplication);
                         return true;
                     }
                     else if (WDocumentManager.IsWorkSiteDocument(pj.FullName, out IWDocument fileDoc) && fileDoc.HasSameID(wSource.DocumentProfile))
                     {
-                        integratedDoc = WProjectDocument.CreateInstance(pj, NativeApplication) as IWIntegratedDocument;
+                        integratedDoc = WProjectDocument.CreateInstance(pj, NativeApplication);
                         return true;
                     }
                 }
@@ -259,7 +259,7 @@ namespace weldaVo.Work.Integration.Objects
                     }
                 }
                 catch { return null; }
-                return WProjectDocument.CreateInstance(project, NativeApplication) as IWOfficeDocument;
+                return WProjectDocument.CreateInstance(project, NativeApplication);
             }
         }
 
@@ -296,7 +296,7 @@ namespace weldaVo.Work.Integration.Objects
                 {
                     if (pj != null && string.Compare(pj.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
                     {
-                        return WProjectDocument.CreateInstance(pj, NativeApplication) as IWOfficeDocument;
+                        return WProjectDocument.CreateInstance(pj, NativeApplication);
                     }
                 }
             }

@@ -103,7 +103,7 @@ namespace weldaVo.Work.Integration.Objects
                 {
                     if (doc != null && string.Compare(doc.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
                     {
-                        integratedDoc = WVisioDocument.CreateInstance(doc, NativeApplication) as IWIntegratedDocument;
+                        integratedDoc = WVisioDocument.CreateInstance(doc, NativeApplication);
                         return true;
                     }
                 }
@@ -152,12 +152,12 @@ namespace weldaVo.Work.Integration.Objects
                         // retried by the ID fallback.
                         if (!validateSourceFileOpened) continue;
 
-                        integratedDoc = WVisioDocument.CreateInstance(doc, NativeApplication) as IWIntegratedDocument;
+                        integratedDoc = WVisioDocument.CreateInstance(doc, NativeApplication);
                         return true;
                     }
                     else if (WDocumentManager.IsWorkSiteDocument(doc.FullName, out IWDocument fileDoc) && fileDoc.HasSameID(wSource.DocumentProfile))
                     {
-                        integratedDoc = WVisioDocument.CreateInstance(doc, NativeApplication) as IWIntegratedDocument;
+                        integratedDoc = WVisioDocument.CreateInstance(doc, NativeApplication);
                         return true;
                     }
                 }
@@ -280,7 +280,7 @@ namespace weldaVo.Work.Integration.Objects
                         return null;
                     }
                     Document document = NativeApplication.ActiveDocument;
-                    return WVisioDocument.CreateInstance(document, NativeApplication) as IWOfficeDocument;
+                    return WVisioDocument.CreateInstance(document, NativeApplication);
                 }
                 catch { return null; }
             }
@@ -329,7 +329,7 @@ namespace weldaVo.Work.Integration.Objects
                 {
                     if (doc != null && string.Compare(doc.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
                     {
-                        return WVisioDocument.CreateInstance(doc, NativeApplication) as IWOfficeDocument;
+                        return WVisioDocument.CreateInstance(doc, NativeApplication);
                     }
                 }
             }
