@@ -757,14 +757,14 @@ namespace weldaVo.Work.Integration.Objects
                                         // open and returns false.
                                         if (!integratedDoc.Save(true, ref canceled) || canceled)
                                         {
-                                            (integratedDoc as IDisposable)?.Dispose();
+                                            integratedDoc.Dispose();
                                             ComUtil.ComRelease(excelWorkbook);
                                             Log.TraceExit();
                                             return false;
                                         }
 
                                         excelWorkbook.Close();
-                                        (integratedDoc as IDisposable)?.Dispose();
+                                        integratedDoc.Dispose();
 
                                     }
                                 }
@@ -907,7 +907,7 @@ namespace weldaVo.Work.Integration.Objects
                     bExclusive = true;
                 }
 
-                object excelExclusive = Convert.ChangeType(bExclusive, typeof(object));
+                object excelExclusive = bExclusive;
                 object corruptLoad = XlCorruptLoad.xlNormalLoad;
                 object readOnly = Missing.Value;
 
@@ -1099,7 +1099,7 @@ namespace weldaVo.Work.Integration.Objects
                 // The active document wrapper and the selection range are released on every path,
                 // including the early returns above.
                 ComUtil.ComRelease(range);
-                (excelDoc as WOfficeDocument)?.Dispose();
+                excelDoc?.Dispose();
             }
             return result;
         }
