@@ -94,9 +94,9 @@ namespace weldaVo.Work.Integration.Objects
         {
             // ReleaseComObject set here makes Dispose release the native application; instances
             // from CreateInstance leave it in place.
-            WExcelApplication addIn = new WExcelApplication(app) { ReleaseComObject = true };
-            addIn.OnCreateComInstance();
-            return addIn;
+            WExcelApplication comInstance = new WExcelApplication(app) { ReleaseComObject = true };
+            comInstance.OnCreateComInstance();
+            return comInstance;
         }
 
         /// <summary>

@@ -46,9 +46,9 @@ namespace weldaVo.Work.Integration.Objects
     {
       // The COM-release instance releases the native application on dispose; the plain instance
       // leaves it to the caller.
-      var o = new WPowerPointApplication(app) {ReleaseComObject = true};
-      o.OnCreateComInstance();
-      return o;
+      var comInstance = new WPowerPointApplication(app) {ReleaseComObject = true};
+      comInstance.OnCreateComInstance();
+      return comInstance;
     }
 
     /// <summary>
