@@ -19,39 +19,39 @@ namespace weldaVo.Work.Integration.Objects
         protected Project NativeDocument { get; set; }
         protected Application NativeApplication { get; set; }
 
-        protected WProjectDocument(Project o, Application app)
+        protected WProjectDocument(Project project, Application app)
         {
-            NativeDocument = o;
+            NativeDocument = project;
             NativeApplication = app;
             // When no application is passed, it is taken from the project, so a null project
             // leaves both properties null.
             if (NativeApplication == null)
             {
-                NativeApplication = o?.Application;
+                NativeApplication = project?.Application;
             }
         }
 
-        public static IWProjectDocument CreateInstance(Project o, Application app)
+        public static IWProjectDocument CreateInstance(Project project, Application app)
         {
-            if (o == null)
+            if (project == null)
             {
                 return null;
             }
 
-            return new WProjectDocument(o, app);
+            return new WProjectDocument(project, app);
         }
 
-        public static IWProjectDocument CreateComReleaseInstance(Project o, Application app)
+        public static IWProjectDocument CreateComReleaseInstance(Project project, Application app)
         {
-            if (o == null)
+            if (project == null)
             {
                 Log.Warn("abort, reason: null native document object");
                 return null;
             }
 
-            WProjectDocument wINSFileDoc = new WProjectDocument(o, app) { ReleaseComObjectOnDispose = true };
-            wINSFileDoc.OnCreateComInstance();
-            return wINSFileDoc;
+            WProjectDocument doc = new WProjectDocument(project, app) { ReleaseComObjectOnDispose = true };
+            doc.OnCreateComInstance();
+            return doc;
         }
 
         #region VIRTUAL METHODS
