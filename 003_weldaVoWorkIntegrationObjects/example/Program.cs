@@ -60,7 +60,7 @@ namespace weldaVo.Work.Integration.Objects.Example
                 Show("OpenDocument(DMS copy Costs.xlsx)", excel.OpenDocument(NewDmsFile("Costs.xlsx", "LIB1-101.1")));
                 Show("DisableUpdateLinksAtOpen", excel.DisableUpdateLinksAtOpen() + $", AskToUpdateLinks={excelHost.AskToUpdateLinks}");
                 Show("RestoreUpdateLinksAtOpen", excel.RestoreUpdateLinksAtOpen() + $", AskToUpdateLinks={excelHost.AskToUpdateLinks}");
-                Family(excel, "Budget.xlsx", "Mail.xlsx", "Costs.xlsx", "LIB1-101.1");
+                SharedCalls(excel, "Budget.xlsx", "Mail.xlsx", "Costs.xlsx", "LIB1-101.1");
                 Show("host: times Costs.xlsx was printed", excelHost.Workbooks[1].PrintCount);
             }
 
@@ -78,7 +78,7 @@ namespace weldaVo.Work.Integration.Objects.Example
                 Show("Compare(Deck.pptx, Deck-revised.pptx)", ppt.Compare(Path.Combine(folder, "Deck.pptx"), revised)
                     + $", merged into Deck.pptx: {string.Join(", ", pptHost.Presentations[1].MergedFiles)}, host visible: {ppt.Visible}");
                 SeedMru(@"PowerPoint", Path.Combine(folder, "Deck.pptx"));
-                Family(ppt, "Deck.pptx", "Attachment.pptx", "Pitch.pptx", "LIB1-202.3");
+                SharedCalls(ppt, "Deck.pptx", "Attachment.pptx", "Pitch.pptx", "LIB1-202.3");
             }
 
             var projectHost = new MSProject.Application();
@@ -104,7 +104,7 @@ namespace weldaVo.Work.Integration.Objects.Example
                     projectHost.Projects[2].Activate();
                 }
                 SeedMru(@"MS Project", Path.Combine(folder, "Schedule.mpp"));
-                Family(project, "Schedule.mpp", null, "Rollout.mpp", "LIB1-303.1");
+                SharedCalls(project, "Schedule.mpp", null, "Rollout.mpp", "LIB1-303.1");
             }
 
             var visioHost = new Visio.Application();
@@ -116,7 +116,7 @@ namespace weldaVo.Work.Integration.Objects.Example
                 Show("host opened Network.vsdx (DMS copy) and Flow.vsdx", visioHost.Documents.Count);
                 Show("ActiveDocument", visio.ActiveDocument?.GetFullName(false));
                 SeedMru(@"Visio", Path.Combine(folder, "Flow.vsdx"));
-                Family(visio, "Flow.vsdx", null, "Network.vsdx", "LIB1-404.2");
+                SharedCalls(visio, "Flow.vsdx", null, "Network.vsdx", "LIB1-404.2");
             }
         }
 
@@ -124,7 +124,7 @@ namespace weldaVo.Work.Integration.Objects.Example
         /// The calls all hosts share. name is a plain open file, protectedName one open in protected
         /// view (or null), dmsName a local copy of the server document with profile ID id.
         /// </summary>
-        static void Family(IWOfficeApplication app, string name, string protectedName, string dmsName, string id)
+        static void SharedCalls(IWOfficeApplication app, string name, string protectedName, string dmsName, string id)
         {
             string file = Path.Combine(folder, name);
             string dmsFile = Path.Combine(folder, "dms-" + dmsName, dmsName);
