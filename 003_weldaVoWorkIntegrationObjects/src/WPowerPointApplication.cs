@@ -1,5 +1,4 @@
 using Com.weldaVo.iwCommandUtilities;
-using ecDotNet;
 using Microsoft.Office.Core;
 using Microsoft.Office.Interop.PowerPoint;
 using Microsoft.Win32;
@@ -47,9 +46,9 @@ namespace weldaVo.Work.Integration.Objects
     {
       // The COM-release instance releases the native application on dispose; the plain instance
       // leaves it to the caller.
-      var o = new WPowerPointApplication(app) {ReleaseComObject = true};
-      o.OnCreateComInstance();
-      return o;
+      var comInstance = new WPowerPointApplication(app) {ReleaseComObject = true};
+      comInstance.OnCreateComInstance();
+      return comInstance;
     }
 
     /// <summary>
@@ -204,7 +203,7 @@ namespace weldaVo.Work.Integration.Objects
             var pres = ptWin?.Presentation;
             if (pres != null && string.Compare(pres.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
             {
-              integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+              integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
               return true;
             }
           }
@@ -215,7 +214,7 @@ namespace weldaVo.Work.Integration.Objects
         {
           if (pres != null && string.Compare(pres.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
           {
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
         }
@@ -264,7 +263,7 @@ namespace weldaVo.Work.Integration.Objects
             // With validateSourceFileOpened false, a path match alone is not accepted; the loop
             // moves on so only the profile ID check below can return true.
             if (!validateSourceFileOpened) { continue; }
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
           // Even when no stored path matches, the file can still count as open when the document
@@ -272,7 +271,7 @@ namespace weldaVo.Work.Integration.Objects
           if (WDocumentManager.IsWorkSiteDocument(pres.FullName, out var wDoc) &&
               wDoc.HasSameID(wSource.DocumentProfile))
           {
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
         }
@@ -282,13 +281,13 @@ namespace weldaVo.Work.Integration.Objects
           if (FoundOpenedDriveFile(wSource, pres))
           {
             if (!validateSourceFileOpened) { continue; }
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
           if (WDocumentManager.IsWorkSiteDocument(pres.FullName, out var wDoc) &&
               wDoc.HasSameID(wSource.DocumentProfile))
           {
-            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWIntegratedDocument;
+            integratedDoc = WPowerPointDocument.CreateInstance(pres, NativeApplication);
             return true;
           }
         }
@@ -373,7 +372,7 @@ namespace weldaVo.Work.Integration.Objects
         {
           if (pres != null && string.Compare(pres.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
           {
-            return WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWOfficeDocument;
+            return WPowerPointDocument.CreateInstance(pres, NativeApplication);
           }
         }
         if (includeProtectedFile)
@@ -383,7 +382,7 @@ namespace weldaVo.Work.Integration.Objects
             var pres = ptWin?.Presentation;
             if (pres != null && string.Compare(pres.FullName, fileName, StringComparison.OrdinalIgnoreCase) == 0)
             {
-              return WPowerPointDocument.CreateInstance(pres, NativeApplication) as IWOfficeDocument;
+              return WPowerPointDocument.CreateInstance(pres, NativeApplication);
             }
           }
         }
@@ -416,7 +415,7 @@ namespace weldaVo.Work.Integration.Objects
               {
                 // The result is created with COM release, so disposing the returned document
                 // releases its presentation reference.
-                return WPowerPointDocument.CreateComReleaseInstance(ptWin.Presentation, NativeApplication) as IWOfficeDocument;
+                return WPowerPointDocument.CreateComReleaseInstance(ptWin.Presentation, NativeApplication);
               }
             }
           }
@@ -426,7 +425,7 @@ namespace weldaVo.Work.Integration.Objects
             // no presentation is returned from this block.
             if (NativeApplication?.Windows.Count > 0)
             {
-              return WPowerPointDocument.CreateComReleaseInstance(NativeApplication.ActivePresentation, NativeApplication) as IWOfficeDocument;
+              return WPowerPointDocument.CreateComReleaseInstance(NativeApplication.ActivePresentation, NativeApplication);
             }
           }
         }
@@ -451,7 +450,7 @@ namespace weldaVo.Work.Integration.Objects
             // Fallback when the active-presentation path fails: takes the last item of the
             // collection, which is one-based, so index Count is the final entry. This instance is
             // created without COM release, unlike the active-document result above.
-            return WPowerPointDocument.CreateInstance(presentations[presentations.Count], NativeApplication) as IWOfficeDocument;
+            return WPowerPointDocument.CreateInstance(presentations[presentations.Count], NativeApplication);
           }
         }
         catch (COMException comEx)
@@ -665,7 +664,7 @@ namespace weldaVo.Work.Integration.Objects
     {
       string subKey = @"Software\Microsoft\Office\" + NativeApplication.Version +
                       @"\PowerPoint\File MRU";
-      using (var regKey = IWorkRegistry.CurrentUser.Invoke().OpenSubKey(subKey, false))
+      using (var regKey = IWorkRegistry.CurrentUser().OpenSubKey(subKey, false))
       {
         // Returns 50 when the key is missing, the value is absent, or it does not parse as an
         // integer; for example, a stored "25" gives 25.
