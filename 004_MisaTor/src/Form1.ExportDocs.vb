@@ -33,7 +33,7 @@ Partial Public Class Form1
         Dim allversionsdoc As Object
         Dim versiondoc As Object
         Dim docexported As Boolean
-        Dim restcallcompletedebug As String = ""
+        Dim baseurl As String = ""
         Dim autoprocessnext As Boolean = True
         Dim cursor As String = ""
         Dim lastitemofprevioussearch As ListViewItem
@@ -42,7 +42,7 @@ Partial Public Class Form1
         Dim documentnumber As Integer = 0
         Dim exportlimit As Integer = 0
         Dim shortcutcounter As Integer
-        Dim duplicatefound As Boolean = True
+        Dim retry As Boolean = True
         Dim errorcount As Integer = 0
         Dim archivingname As String = ""
 
@@ -71,7 +71,7 @@ Partial Public Class Form1
 
                     ' The base URL is kept so each page appends its cursor to the base, not to a
                     ' URL that already carries an older cursor.
-                    restcallcompletedebug = url
+                    baseurl = url
                     autoprocessnext = True
                     cursor = ""
 
@@ -87,7 +87,7 @@ Partial Public Class Form1
 
                                 ' The cursor comes from the previous response; an empty cursor
                                 ' means the first page, fetched with the base URL.
-                                url = restcallcompletedebug & "&cursor=" & cursor
+                                url = baseurl & "&cursor=" & cursor
 
                             End If
                         Else
@@ -168,14 +168,13 @@ Partial Public Class Form1
 
                                     If chkDebug.Checked = True Then WriteLog(True, "DEBUG: Exporting Doc=" + document("id"))
 
-                                    ' duplicatefound doubles as the retry flag. This code clears
-                                    ' it on a duplicate or after the last failed attempt; on
-                                    ' success it does not clear it, so the loop ends only if
-                                    ' ExportDoc does.
-                                    duplicatefound = True
+                                    ' This code clears retry on a duplicate or after the last
+                                    ' failed attempt; on success it does not clear it, so the
+                                    ' loop ends only if ExportDoc does.
+                                    retry = True
                                     errorcount = 0
 
-                                    While duplicatefound = True
+                                    While retry = True
 
                                         If errorcount > 0 Then
                                             lastitemofprevioussearch = lvProgress.Items.Add(document("id") + " ...Retrying export (" + errorcount.ToString + ")")
@@ -187,7 +186,7 @@ Partial Public Class Form1
 
                                         ' archivingname receives the path the document was written
                                         ' to and is used for the report row.
-                                        If ExportDoc(document, location, bolDuplicateFile, duplicatefound, archivingname) = True Then
+                                        If ExportDoc(document, location, bolDuplicateFile, retry, archivingname) = True Then
                                             docexported = True
                                             exporteddocs = exporteddocs + 1
 
@@ -223,14 +222,14 @@ Partial Public Class Form1
                                             ' counts as exported, so no failure message follows.
                                             If bolDuplicateFile = True Then
                                                 duplicatedocs = duplicatedocs + 1
-                                                duplicatefound = False
+                                                retry = False
                                                 docexported = True
                                             Else
                                                 ' errorcount runs 0 to 9, so a document gets ten
                                                 ' attempts before it is counted as failed.
                                                 If errorcount >= 9 Then
                                                     faileddocs = faileddocs + 1
-                                                    duplicatefound = False
+                                                    retry = False
                                                     docexported = False
                                                 Else
                                                     errorcount = errorcount + 1
@@ -364,10 +363,10 @@ Partial Public Class Form1
 
                                         If chkDebug.Checked = True Then WriteLog(True, "DEBUG: Exporting Doc=" + document("id"))
 
-                                        duplicatefound = True
+                                        retry = True
                                         errorcount = 0
 
-                                        While duplicatefound = True
+                                        While retry = True
 
                                             If errorcount > 0 Then
                                                 lastitemofprevioussearch = lvProgress.Items.Add("Error exporting " + document("id") + "...Retrying export (" + errorcount.ToString + ")")
@@ -377,19 +376,19 @@ Partial Public Class Form1
                                                 WriteException("Error exporting " + document("id") + "...Retrying export (" + errorcount.ToString + ")")
                                             End If
 
-                                            If ExportDoc(document, location, bolDuplicateFile, duplicatefound) = True Then
+                                            If ExportDoc(document, location, bolDuplicateFile, retry) = True Then
                                                 docexported = True
                                                 exporteddocs = exporteddocs + 1
                                                 totalsize += document("size")
                                             Else
                                                 If bolDuplicateFile = True Then
-                                                    duplicatefound = False
+                                                    retry = False
                                                     duplicatedocs = duplicatedocs + 1
                                                     docexported = True
                                                 Else
                                                     If errorcount >= 9 Then
                                                         faileddocs = faileddocs + 1
-                                                        duplicatefound = False
+                                                        retry = False
                                                         docexported = False
                                                     Else
                                                         errorcount = errorcount + 1
@@ -430,10 +429,10 @@ Partial Public Class Form1
 
                                                     If chkDebug.Checked = True Then WriteLog(True, "DEBUG: Exporting Doc=" + document("id"))
 
-                                                    duplicatefound = True
+                                                    retry = True
                                                     errorcount = 0
 
-                                                    While duplicatefound = True
+                                                    While retry = True
 
                                                         If errorcount > 0 Then
                                                             lastitemofprevioussearch = lvProgress.Items.Add("Error exporting " + document("id") + "...Retrying export (" + errorcount.ToString + ")")
@@ -445,19 +444,19 @@ Partial Public Class Form1
 
                                                         ' Each version goes through the same ten-attempt
                                                         ' retry and duplicate rules as a single document.
-                                                        If ExportDoc(versiondoc, location, bolDuplicateFile, duplicatefound) = True Then
+                                                        If ExportDoc(versiondoc, location, bolDuplicateFile, retry) = True Then
                                                             docexported = True
                                                             exporteddocs = exporteddocs + 1
                                                             totalsize += versiondoc("size")
                                                         Else
                                                             If bolDuplicateFile = True Then
-                                                                duplicatefound = False
+                                                                retry = False
                                                                 duplicatedocs = duplicatedocs + 1
                                                                 docexported = True
                                                             Else
                                                                 If errorcount >= 9 Then
                                                                     faileddocs = faileddocs + 1
-                                                                    duplicatefound = False
+                                                                    retry = False
                                                                     docexported = False
                                                                 Else
                                                                     errorcount = errorcount + 1
