@@ -18,46 +18,46 @@ Partial Public Class Form1
     Private Sub ExportContainer(url As String, type As String)
         Try
 
-            Dim data1 As Object
+            Dim results As Object
 
-            data1 = RestCall(url, "GET", "")
+            results = RestCall(url, "GET", "")
 
             Select Case type
 
                 Case "mymatters", "myfavorites"
 
-                    data1 = data1("data")
+                    results = results("data")
 
 
                 Case "recentmatters"
 
                     ' Recent matters nest their rows one level deeper, under "results".
-                    data1 = data1("data")("results")
+                    results = results("data")("results")
 
                 Case "subscription"
 
-                    data1 = data1("data")
+                    results = results("data")
 
             End Select
-            For Each rows As Object In data1
-                Dim targetPath As String = txtExportTo.Text + "\" & rows("name")
+            For Each entry As Object In results
+                Dim targetPath As String = txtExportTo.Text + "\" & entry("name")
                 ' Names with ".." or a rooted path are rejected here, before anything is exported.
                 If Not IsInsideFolder(txtExportTo.Text, targetPath) Then
-                    WriteLog(bolLog, "ERROR: in ExportContainer: skipped item outside export folder: " & rows("name"))
+                    WriteLog(bolLog, "ERROR: in ExportContainer: skipped item outside export folder: " & entry("name"))
                     Continue For
                 End If
                 ' Option Compare Text makes these cases case-insensitive, so "folder_shortcut"
                 ' also matches. Unlisted types are skipped silently.
-                Select Case rows("wstype")
+                Select Case entry("wstype")
                     Case "folder"
-                        ExportFolder(rows("id"), rows("name"), txtExportTo.Text, targetPath, False, False, "category")
+                        ExportFolder(entry("id"), entry("name"), txtExportTo.Text, targetPath, False, False, "category")
                     Case "Folder_shortcut"
                         ' Shortcuts export their target's id, not the shortcut row's own id.
-                        ExportFolder(rows("target")("id"), rows("name"), txtExportTo.Text, targetPath, False, True, rows("wstype"))
+                        ExportFolder(entry("target")("id"), entry("name"), txtExportTo.Text, targetPath, False, True, entry("wstype"))
                     Case "workspace_shortcut"
-                        ExportFolder(rows("target")("id"), rows("name"), txtExportTo.Text, targetPath, True, False, rows("wstype"))
+                        ExportFolder(entry("target")("id"), entry("name"), txtExportTo.Text, targetPath, True, False, entry("wstype"))
                     Case "workspace"
-                        ExportFolder(rows("id"), rows("name"), txtExportTo.Text, targetPath, True, False, rows("wstype"))
+                        ExportFolder(entry("id"), entry("name"), txtExportTo.Text, targetPath, True, False, entry("wstype"))
                 End Select
 
             Next
@@ -98,15 +98,15 @@ Partial Public Class Form1
 
             If data.containskey("data") Then
 
-                For Each rows In data("data")
+                For Each entry In data("data")
 
 
                     ' Names are joined in the order the server returns them, e.g. "Clients" and
                     ' "Acme" give "Clients\Acme". The result is empty when no "data" is returned.
                     If folders = "" Then
-                        folders = rows("name")
+                        folders = entry("name")
                     Else
-                        folders += "\" + rows("name")
+                        folders += "\" + entry("name")
                     End If
 
                 Next
