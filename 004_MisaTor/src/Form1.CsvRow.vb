@@ -9,7 +9,7 @@ Partial Public Class Form1
     ''' a failing row does not stop the caller.
     ''' </summary>
     Private Function ProcessCSVRow(ByVal csvfields As String(), ByVal csvfilenamefieldnumber As Integer, ByVal csvfoldermapfieldnumber As Integer, ByVal boltest As Boolean, ByVal versionimporttype As Integer, ByVal docnum As Integer, ByVal version As Integer, ByVal typefield As Integer)
-        Dim sseg As ListViewItem
+        Dim progressitem As ListViewItem
         Dim jsonresults = Nothing
         Dim strdestinationfolder As String = ""
         Dim strWorkspaceName As String = ""
@@ -24,8 +24,8 @@ Partial Public Class Form1
         Try
             ' Debug.Print calls are removed from release builds.
             Debug.Print(Join(csvfields, ","))
-            sseg = lvProgress.Items.Add(String.Join(",", csvfields))
-            sseg.EnsureVisible()
+            progressitem = lvProgress.Items.Add(String.Join(",", csvfields))
+            progressitem.EnsureVisible()
             'find workspace based on workspace name in csv file
             If rbCSVImportIntoMetadataWorkspaces.Checked = True Then
                 'find corresponding workspace
@@ -37,15 +37,15 @@ Partial Public Class Form1
                 Select Case workspaceposition
                     Case -1
                         jsonresults = Nothing
-                        sseg = lvProgress.Items.Add("Error locating Workspace")
-                        sseg.ForeColor = Color.Red
+                        progressitem = lvProgress.Items.Add("Error locating Workspace")
+                        progressitem.ForeColor = Color.Red
                         WriteLog(bolLog, "ERROR: locating Workspace " & Join(csvfields, ","))
                         WriteException("ERROR: locating Workspace " & Join(csvfields, ","), Nothing, Nothing)
                     Case 0
                         jsonresults = Nothing
                         'No workspaces found that match
-                        sseg = lvProgress.Items.Add("No Workspace found")
-                        sseg.ForeColor = Color.Red
+                        progressitem = lvProgress.Items.Add("No Workspace found")
+                        progressitem.ForeColor = Color.Red
                         WriteLog(bolLog, "ERROR: No Workspaces found " & Join(csvfields, ","))
                         WriteException("ERROR: No Workspaces found " & Join(csvfields, ","), Nothing, Nothing)
                     Case 1
@@ -53,8 +53,8 @@ Partial Public Class Form1
                     Case Else
                         jsonresults = Nothing
                         'more than one workspace found
-                        sseg = lvProgress.Items.Add("Multiple Workspace found")
-                        sseg.ForeColor = Color.Red
+                        progressitem = lvProgress.Items.Add("Multiple Workspace found")
+                        progressitem.ForeColor = Color.Red
                         WriteLog(bolLog, "ERROR: Multiple Workspaces found " & Join(csvfields, ","))
                         WriteException("ERROR: Multiple Workspaces found " & Join(csvfields, ","), Nothing, Nothing)
                 End Select
@@ -77,8 +77,8 @@ Partial Public Class Form1
                                 ' "wstype" and "database" directly from jsonresults.
                                 jsonresults = jsonresults("data")
                             Else
-                                sseg = lvProgress.Items.Add("Error locating workspace using Workspace ID")
-                                sseg.ForeColor = Color.Red
+                                progressitem = lvProgress.Items.Add("Error locating workspace using Workspace ID")
+                                progressitem.ForeColor = Color.Red
                                 WriteLog(bolLog, "ERROR: locating Workspace using Workspace ID " & lblWorkspaceID.Text)
                                 WriteException("ERROR: locating Workspace using Workspace ID " & lblWorkspaceID.Text, Nothing, Nothing)
                                 jsonresults = Nothing
@@ -134,12 +134,12 @@ Partial Public Class Form1
                 ElseIf rbAddDocsBasedonMetadataMap.Checked = True Then
                     ' Only the first matching mapping row is used. The comparison ignores case,
                     ' and the folder template in SubItems(1) has its variables expanded.
-                    For Each cleafnode In lvCSVFolderMappings.Items
-                        If cleafnode.Text.ToUpper = csvfields(csvfoldermapfieldnumber).ToUpper Then
+                    For Each foldermapping In lvCSVFolderMappings.Items
+                        If foldermapping.Text.ToUpper = csvfields(csvfoldermapfieldnumber).ToUpper Then
                             If strdestinationfolder = "" Then
-                                strdestinationfolder = CheckForVariablesInFolderPath(cleafnode.SubItems(1).Text, jsonresults)
+                                strdestinationfolder = CheckForVariablesInFolderPath(foldermapping.SubItems(1).Text, jsonresults)
                             Else
-                                strdestinationfolder += "\" + CheckForVariablesInFolderPath(cleafnode.SubItems(1).Text, jsonresults)
+                                strdestinationfolder += "\" + CheckForVariablesInFolderPath(foldermapping.SubItems(1).Text, jsonresults)
                             End If
                             Exit For
                         End If
@@ -155,8 +155,8 @@ Partial Public Class Form1
                     strWorkspaceName = jsonresults("name") + "\" + strdestinationfolder
                 End If
                 If boltest = True Then
-                    sseg = lvProgress.Items.Add("Import location will be " + strWorkspaceName)
-                    sseg.ForeColor = Color.Green
+                    progressitem = lvProgress.Items.Add("Import location will be " + strWorkspaceName)
+                    progressitem.ForeColor = Color.Green
                 End If
                 strNewFileName = csvfields(csvfilenamefieldnumber)
                 'If checking for valid import files here then no processing of metadata is required
@@ -165,27 +165,27 @@ Partial Public Class Form1
                         Dim tuplestats As Tuple(Of Long, Integer) = GetDirectoryStats(strNewFileName)
                         ' The progress maximum grows by the second stats value even in test runs.
                         pbarImport.Maximum += tuplestats.Item2
-                        sseg = lvProgress.Items.Add("Directory defined in CSV file will be imported: " + strNewFileName)
-                        sseg.ForeColor = Color.Green
+                        progressitem = lvProgress.Items.Add("Directory defined in CSV file will be imported: " + strNewFileName)
+                        progressitem.ForeColor = Color.Green
                         If boltest = False Then
                             'jsonresults is workspace
-                            Dim strml() As String = strdestinationfolder.Split("\")
+                            Dim folderparts() As String = strdestinationfolder.Split("\")
                             Dim incrementcount As Integer = 0
-                            Dim lvfjsonresults = jsonresults
+                            Dim folderjson = jsonresults
                             Dim subfolderparentid = ""
-                            For Each strf In strml
+                            For Each subfoldername In folderparts
                                 incrementcount += 1
                                 If incrementcount = 1 Then
-                                    lvfjsonresults = CreateOrFindFolder(lvfjsonresults("id"), strf, lvfjsonresults("wstype"), True, False)
-                                    subfolderparentid = lvfjsonresults("id")
+                                    folderjson = CreateOrFindFolder(folderjson("id"), subfoldername, folderjson("wstype"), True, False)
+                                    subfolderparentid = folderjson("id")
                                 Else
-                                    lvfjsonresults = CreateOrFindFolder(subfolderparentid, strf, lvfjsonresults("folder_type"), True, False)
-                                    subfolderparentid = lvfjsonresults("id")
+                                    folderjson = CreateOrFindFolder(subfolderparentid, subfoldername, folderjson("folder_type"), True, False)
+                                    subfolderparentid = folderjson("id")
                                 End If
                             Next
-                            ' lvfjsonresults now holds the deepest folder, so its name goes with
+                            ' folderjson now holds the deepest folder, so its name goes with
                             ' its id.
-                            ImportFolder(strNewFileName, subfolderparentid, "folder", lvfjsonresults("name"))
+                            ImportFolder(strNewFileName, subfolderparentid, "folder", folderjson("name"))
                         End If
                     End If
                 Else
@@ -195,22 +195,22 @@ Partial Public Class Form1
                         ' Otherwise it falls through and is imported as a single document with
                         ' metadata.
                         If chkExtractZipFiles.Checked And validBatchCSVImportZipTypes.Contains(csvfields(typefield).ToLower) Then
-                            sseg = lvProgress.Items.Add("Zip file will be extracted and imported: " + strNewFileName)
-                            sseg.ForeColor = Color.Green
+                            progressitem = lvProgress.Items.Add("Zip file will be extracted and imported: " + strNewFileName)
+                            progressitem.ForeColor = Color.Green
                             If boltest = False Then
                                 'jsonresults is workspace
-                                Dim strml() As String = strdestinationfolder.Split("\")
+                                Dim folderparts() As String = strdestinationfolder.Split("\")
                                 Dim incrementcount As Integer = 0
-                                Dim lvfjsonresults = jsonresults
+                                Dim folderjson = jsonresults
                                 Dim subfolderparentid = ""
-                                For Each strf In strml
+                                For Each subfoldername In folderparts
                                     incrementcount += 1
                                     If incrementcount = 1 Then
-                                        lvfjsonresults = CreateOrFindFolder(lvfjsonresults("id"), strf, lvfjsonresults("wstype"), True, False)
-                                        subfolderparentid = lvfjsonresults("id")
+                                        folderjson = CreateOrFindFolder(folderjson("id"), subfoldername, folderjson("wstype"), True, False)
+                                        subfolderparentid = folderjson("id")
                                     Else
-                                        lvfjsonresults = CreateOrFindFolder(subfolderparentid, strf, lvfjsonresults("folder_type"), True, False)
-                                        subfolderparentid = lvfjsonresults("id")
+                                        folderjson = CreateOrFindFolder(subfolderparentid, subfoldername, folderjson("folder_type"), True, False)
+                                        subfolderparentid = folderjson("id")
                                     End If
                                 Next
                                 ' This folder walk repeats the one in the directory branch above.
@@ -278,9 +278,9 @@ Partial Public Class Form1
                                     'bad value in csv then check default value 
                                     WriteLog(bolLog, "Invalid Doc Type in csv row")
                                     If chkDebug.Checked Then
-                                        sseg = lvProgress.Items.Add("Invalid Doc Type in csv row")
-                                        sseg.ForeColor = Color.Red
-                                        sseg.EnsureVisible()
+                                        progressitem = lvProgress.Items.Add("Invalid Doc Type in csv row")
+                                        progressitem.ForeColor = Color.Red
+                                        progressitem.EnsureVisible()
                                     End If
                                     'check here if default metadata is in profile
                                     If dicDefaultProfileFields.Item("type") <> "" Then
@@ -289,9 +289,9 @@ Partial Public Class Form1
                                         Else
                                             WriteLog(bolLog, "Invalid Default Doc Type " & dicDefaultProfileFields.Item("type"))
                                             If chkDebug.Checked Then
-                                                sseg = lvProgress.Items.Add("Invalid Default Doc Type " & dicDefaultProfileFields.Item("type"))
-                                                sseg.ForeColor = Color.Red
-                                                sseg.EnsureVisible()
+                                                progressitem = lvProgress.Items.Add("Invalid Default Doc Type " & dicDefaultProfileFields.Item("type"))
+                                                progressitem.ForeColor = Color.Red
+                                                progressitem.EnsureVisible()
                                             End If
                                         End If
                                     Else
@@ -309,9 +309,9 @@ Partial Public Class Form1
                                     'bad value in csv then check default value 
                                     WriteLog(bolLog, "Invalid Doc Class in csv row")
                                     If chkDebug.Checked Then
-                                        sseg = lvProgress.Items.Add("Invalid Doc Class in csv row")
-                                        sseg.ForeColor = Color.Red
-                                        sseg.EnsureVisible()
+                                        progressitem = lvProgress.Items.Add("Invalid Doc Class in csv row")
+                                        progressitem.ForeColor = Color.Red
+                                        progressitem.EnsureVisible()
                                     End If
                                     'check here if default metadata is in profile
                                     If dicDefaultProfileFields.Item("class") <> "" Then
@@ -320,9 +320,9 @@ Partial Public Class Form1
                                         Else
                                             WriteLog(bolLog, "Invalid Default Doc Class " & dicDefaultProfileFields.Item("class"))
                                             If chkDebug.Checked Then
-                                                sseg = lvProgress.Items.Add("Invalid Default Doc Class " & dicDefaultProfileFields.Item("class"))
-                                                sseg.ForeColor = Color.Red
-                                                sseg.EnsureVisible()
+                                                progressitem = lvProgress.Items.Add("Invalid Default Doc Class " & dicDefaultProfileFields.Item("class"))
+                                                progressitem.ForeColor = Color.Red
+                                                progressitem.EnsureVisible()
                                             End If
                                         End If
                                     Else
@@ -358,9 +358,9 @@ Partial Public Class Form1
                                     'bad value in csv then check default value 
                                     WriteLog(bolLog, "Invalid Author in csv row")
                                     If chkDebug.Checked Then
-                                        sseg = lvProgress.Items.Add("Invalid Author in csv row")
-                                        sseg.ForeColor = Color.Red
-                                        sseg.EnsureVisible()
+                                        progressitem = lvProgress.Items.Add("Invalid Author in csv row")
+                                        progressitem.ForeColor = Color.Red
+                                        progressitem.EnsureVisible()
                                     End If
                                     'check here if default metadata is in profile
                                     If dicDefaultProfileFields.Item("author") <> "" Then
@@ -369,9 +369,9 @@ Partial Public Class Form1
                                         Else
                                             WriteLog(bolLog, "Invalid Default Author " & dicDefaultProfileFields.Item("author"))
                                             If chkDebug.Checked Then
-                                                sseg = lvProgress.Items.Add("Invalid Author " & dicDefaultProfileFields.Item("author"))
-                                                sseg.ForeColor = Color.Red
-                                                sseg.EnsureVisible()
+                                                progressitem = lvProgress.Items.Add("Invalid Author " & dicDefaultProfileFields.Item("author"))
+                                                progressitem.ForeColor = Color.Red
+                                                progressitem.EnsureVisible()
                                             End If
                                         End If
                                     End If
@@ -387,9 +387,9 @@ Partial Public Class Form1
                                 Else
                                     WriteLog(bolLog, "No Default Author specified in Import Options")
                                     If chkDebug.Checked Then
-                                        sseg = lvProgress.Items.Add("No Default Author specified in Import Options")
-                                        sseg.ForeColor = Color.Red
-                                        sseg.EnsureVisible()
+                                        progressitem = lvProgress.Items.Add("No Default Author specified in Import Options")
+                                        progressitem.ForeColor = Color.Red
+                                        progressitem.EnsureVisible()
                                     End If
                                 End If
                             End If
@@ -405,9 +405,9 @@ Partial Public Class Form1
                                     'bad value in csv then check default value 
                                     WriteLog(bolLog, "Invalid Operator in csv row")
                                     If chkDebug.Checked Then
-                                        sseg = lvProgress.Items.Add("Invalid Operator in csv row")
-                                        sseg.ForeColor = Color.Red
-                                        sseg.EnsureVisible()
+                                        progressitem = lvProgress.Items.Add("Invalid Operator in csv row")
+                                        progressitem.ForeColor = Color.Red
+                                        progressitem.EnsureVisible()
                                     End If
                                     'check here if default metadata is in profile
                                     If dicDefaultProfileFields.Item("operator") <> "" Then
@@ -416,9 +416,9 @@ Partial Public Class Form1
                                         Else
                                             WriteLog(bolLog, "Invalid Default Operator " & dicDefaultProfileFields.Item("operator"))
                                             If chkDebug.Checked Then
-                                                sseg = lvProgress.Items.Add("Invalid Default Operator " & dicDefaultProfileFields.Item("operator"))
-                                                sseg.ForeColor = Color.Red
-                                                sseg.EnsureVisible()
+                                                progressitem = lvProgress.Items.Add("Invalid Default Operator " & dicDefaultProfileFields.Item("operator"))
+                                                progressitem.ForeColor = Color.Red
+                                                progressitem.EnsureVisible()
                                             End If
                                         End If
                                     End If
@@ -442,8 +442,8 @@ Partial Public Class Form1
                                 Else
                                     ' An unparseable date only drops this field; the document is
                                     ' still imported.
-                                    sseg = lvProgress.Items.Add("Invalid create date format detected " & dicProfileFields.Item("createdate"))
-                                    sseg.ForeColor = Color.Red
+                                    progressitem = lvProgress.Items.Add("Invalid create date format detected " & dicProfileFields.Item("createdate"))
+                                    progressitem.ForeColor = Color.Red
                                     WriteLog(bolLog, "Invalid create date format " & dicProfileFields.Item("createdate") & " " & strNewFileName)
                                 End If
                             End If
@@ -459,8 +459,8 @@ Partial Public Class Form1
                                         dicCustomMetadata.Add("edit_date", Convert.ToDateTime(dicProfileFields.Item("editdate")).ToString("yyyy-MM-ddTHH:mm:ss.fffffffzzz"))
                                     End If
                                 Else
-                                    sseg = lvProgress.Items.Add("Invalid edit date format detected " & dicProfileFields.Item("editdate"))
-                                    sseg.ForeColor = Color.Red
+                                    progressitem = lvProgress.Items.Add("Invalid edit date format detected " & dicProfileFields.Item("editdate"))
+                                    progressitem.ForeColor = Color.Red
                                     WriteLog(bolLog, "Invalid edit date format " & dicProfileFields.Item("editdate") & " " & strNewFileName)
                                 End If
                             End If
@@ -537,8 +537,8 @@ Partial Public Class Form1
 
                         End If
                     Else
-                        sseg = lvProgress.Items.Add("File not found")
-                        sseg.ForeColor = Color.Red
+                        progressitem = lvProgress.Items.Add("File not found")
+                        progressitem.ForeColor = Color.Red
                         WriteLog(bolLog, "ERROR: File not found " & Join(csvfields, ","))
                         WriteException("ERROR: File not found " & Join(csvfields, ","), Nothing, Nothing)
                     End If
@@ -549,15 +549,15 @@ Partial Public Class Form1
             Dim errorline As String = st.ToString.Substring(st.ToString.IndexOf(":line ") + 6)
             errorline = errorline.Replace(vbCrLf, "")
             WriteLog(bolLog, "ERROR: in ProcessCSVRow: Line number " & errorline & " : " & ex.Message)
-            sseg = lvProgress.Items.Add(ex.Message)
-            sseg.ForeColor = Color.Red
-            sseg.EnsureVisible()
+            progressitem = lvProgress.Items.Add(ex.Message)
+            progressitem.ForeColor = Color.Red
+            progressitem.EnsureVisible()
             ' Detail messages are nested under the returned tree node.
             treeparent = WriteException("Error in ProcessCSVRow routine", Nothing, Nothing)
             WriteException(ex.Message, treeparent, Nothing)
         End Try
-        ' sseg is set at the top and again in the Catch block, so it is never Nothing here.
-        sseg.EnsureVisible()
+        ' progressitem is set at the top and again in the Catch block, so it is never Nothing here.
+        progressitem.EnsureVisible()
         ' Lets the form repaint between rows. Other UI handlers can also run during the batch.
         Application.DoEvents()
         Return newdoc
