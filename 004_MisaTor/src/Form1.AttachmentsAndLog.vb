@@ -39,9 +39,9 @@ Partial Public Class Form1
             lst.EnsureVisible()
 
 
-            Dim com As String
-            com = "/libraries/" + document("database") + "/email/" & document("id")
-            Dim content = RestCall(com, "GET", "")
+            Dim emailurl As String
+            emailurl = "/libraries/" + document("database") + "/email/" & document("id")
+            Dim content = RestCall(emailurl, "GET", "")
 
             content = content("data")
             Dim attachments = content("attachments")
@@ -65,13 +65,13 @@ Partial Public Class Form1
                     strFilename = location & "\" & CheckName(strName) & " (" & document("document_number") & "v" & document("version") & ") " & CheckName(CStr(attachment("name")))
                 End If
 
-                Dim comm As String
-                comm = "/libraries/" + document("database") + "/email/" & document("id") & "/attachments/" + attachment("id") + "/download"
+                Dim downloadurl As String
+                downloadurl = "/libraries/" + document("database") + "/email/" & document("id") & "/attachments/" + attachment("id") + "/download"
                 ' Called before the request is built because the header below reads x_auth_token.
                 RefreshToken()
 
 
-                Dim request = WebRequest.CreateHttp(customerendpoint + comm)
+                Dim request = WebRequest.CreateHttp(customerendpoint + downloadurl)
                 ' txtTimeout holds seconds and Timeout takes milliseconds, so 30 becomes 30000.
                 ' Non-numeric text throws into the Catch below, which ends the whole attachment
                 ' loop.

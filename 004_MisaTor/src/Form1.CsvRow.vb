@@ -162,9 +162,9 @@ Partial Public Class Form1
                 'If checking for valid import files here then no processing of metadata is required
                 If validBatchCSVImportDirectories.Contains(csvfields(typefield).ToLower) Then
                     If Directory.Exists(strNewFileName) Then
-                        Dim tuplestats As Tuple(Of Long, Integer) = GetDirectoryStats(strNewFileName)
+                        Dim dirstats As Tuple(Of Long, Integer) = GetDirectoryStats(strNewFileName)
                         ' The progress maximum grows by the second stats value even in test runs.
-                        pbarImport.Maximum += tuplestats.Item2
+                        pbarImport.Maximum += dirstats.Item2
                         progressitem = lvProgress.Items.Add("Directory defined in CSV file will be imported: " + strNewFileName)
                         progressitem.ForeColor = Color.Green
                         If boltest = False Then

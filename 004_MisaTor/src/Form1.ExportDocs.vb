@@ -26,7 +26,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub ExportDocs(ByVal db As String, ByVal folderid As String, ByVal location As String, ByRef exporteddocs As Integer, ByRef faileddocs As Integer, ByRef duplicatedocs As Integer, ByRef totaldocsinfolder As Integer, ByVal foldertype As String)
 
-        Dim folderstemp400new As New List(Of String)
+        Dim folderurls As New List(Of String)
         Dim url As String
         Dim documents As Object
         Dim document As Object
@@ -58,16 +58,16 @@ Partial Public Class Form1
 
                 WriteLog(bolLog, "Exporting from folder using documents endpoint and cursor - " & folderid)
 
-                ' Searches are handed to ExportSearchFolder and folderstemp400new stays empty, so
+                ' Searches are handed to ExportSearchFolder and folderurls stays empty, so
                 ' the paging loop below does not run for them.
                 If foldertype = "search" Or foldertype = "searchfolder" Then
                     ExportSearchFolder(db, folderid, location, exporteddocs, faileddocs, duplicatedocs, totaldocsinfolder)
                     Console.WriteLine("done")
                 Else
-                    folderstemp400new.Add("/libraries/" & db & "/documents?paging_mode=standard_cursor&sort_order=asc&include_subtree=false&limit=" & doclimitexport.ToString & "&container_id=" & folderid)
+                    folderurls.Add("/libraries/" & db & "/documents?paging_mode=standard_cursor&sort_order=asc&include_subtree=false&limit=" & doclimitexport.ToString & "&container_id=" & folderid)
                 End If
 
-                For Each url In folderstemp400new
+                For Each url In folderurls
 
                     ' The base URL is kept so each page appends its cursor to the base, not to a
                     ' URL that already carries an older cursor.

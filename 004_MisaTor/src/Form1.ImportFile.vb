@@ -794,7 +794,7 @@ Partial Public Class Form1
                                                 ' The file is read and written in chunks of
                                                 ' 1,310,720 bytes (1.25 MiB), so large files never
                                                 ' have to fit in memory.
-                                                Dim buffer As Integer = 1310720
+                                                Dim chunksize As Integer = 1310720
                                                 Dim nDataLen As Long
 
 
@@ -815,7 +815,7 @@ Partial Public Class Form1
                                                 req.Timeout = -1
 
                                                 inFileStream = IO.File.OpenRead(filepath)
-                                                Dim buffer2 = utf8.GetBytes(reqstr.ToString())
+                                                Dim headerbytes = utf8.GetBytes(reqstr.ToString())
                                                 nDataLen = reqstr.Length + inFileStream.Length + Closure.Length
 
 
@@ -826,7 +826,7 @@ Partial Public Class Form1
                                                 ' used as is because the closing boundary holds only
                                                 ' ASCII dashes, hex digits and CRLF, so one char is
                                                 ' one byte.
-                                                nDataLen = buffer2.Length + inFileStream.Length + Closure.Length
+                                                nDataLen = headerbytes.Length + inFileStream.Length + Closure.Length
 
                                                 req.ContentLength = nDataLen
 
@@ -835,17 +835,17 @@ Partial Public Class Form1
                                                         dataStream.WriteTimeout = -1 'Timeout.Infinite
                                                         dataStream.ReadTimeout = -1 'Timeout.Infinite
                                                         ' Encoding the same text again gives the same bytes
-                                                        ' that were counted in buffer2, so ContentLength
+                                                        ' that were counted in headerbytes, so ContentLength
                                                         ' still matches.
                                                         Dim buffer3 = utf8.GetBytes(reqstr.ToString())
 
                                                         dataStream.Write(buffer3, 0, buffer3.Length)
                                                         Dim binaryReader As BinaryReader = New BinaryReader(inFileStream)
                                                         Do While inFileStream.Position < inFileStream.Length
-                                                            ' ReadBytes returns at most buffer bytes and fewer
+                                                            ' ReadBytes returns at most chunksize bytes and fewer
                                                             ' on the last chunk. Only the bytes actually read
                                                             ' are written.
-                                                            buffer3 = binaryReader.ReadBytes(buffer)
+                                                            buffer3 = binaryReader.ReadBytes(chunksize)
                                                             dataStream.Write(buffer3, 0, buffer3.Length)
                                                             ' The percentage is position over length times 100;
                                                             ' for example 2,621,440 of 10,485,760 bytes gives

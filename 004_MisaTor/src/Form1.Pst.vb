@@ -50,7 +50,7 @@ Partial Public Class Form1
     Private Sub ViewPSTFile(Optional ByRef strPSTFile As String = "")
 
         Dim root As Redemption.RDOFolder
-        Dim parentn As TreeNode
+        Dim rootnode As TreeNode
         Dim bolCheckMark As Boolean
 
         Try
@@ -87,9 +87,9 @@ Partial Public Class Form1
             Dim rootnodestring = root.folderpath.ToString().Replace("\", "")
             ' The node key is the folder EntryID. ImportPSTFolders and ImportPSTFolder read it
             ' back through Node.Name to reopen the folder, so the key must stay the EntryID.
-            parentn = Me.trvPSTFolders.Nodes.Add(root.EntryID, rootnodestring, "Personal Folders")
-            RecurseLoadFolders(root, parentn)
-            parentn.Expand()
+            rootnode = Me.trvPSTFolders.Nodes.Add(root.EntryID, rootnodestring, "Personal Folders")
+            RecurseLoadFolders(root, rootnode)
+            rootnode.Expand()
 
             Exit Sub
 

@@ -119,7 +119,7 @@ Partial Public Class Form1
 
     Private Function SetControls() As Boolean
         Dim cc As System.Windows.Forms.ColumnHeader
-        Dim working As Object
+        Dim allcaptions As Object
         Dim databases As Object
         Dim path As String
         Dim item As Windows.Forms.ListViewItem
@@ -157,17 +157,17 @@ Partial Public Class Form1
 
             'Get user and library setups from web API
             path = txtServerURL.Text & "/work/web/startup/init-data"
-            working = RestCall(path, "GET", "")
-            If working Is Nothing Then
+            allcaptions = RestCall(path, "GET", "")
+            If allcaptions Is Nothing Then
                 MessageBox.Show("User " & userid & " is not configured in the weldaVo web database, please contact IT")
                 SetControls = False
                 Exit Function
             End If
 
-            working = working("data")("all_captions")
+            allcaptions = allcaptions("data")("all_captions")
             ' A missing level anywhere in this lookup throws, and the locale falls back to "1033".
             Try
-                locale = working(libraryid)("0")("locale")
+                locale = allcaptions(libraryid)("0")("locale")
             Catch ex As Exception
                 locale = "1033"
             End Try

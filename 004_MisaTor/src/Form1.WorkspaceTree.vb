@@ -183,12 +183,12 @@ Partial Public Class Form1
     ''' If that result is Nothing, the second pass returns False.
     ''' </summary>
     Private Function IsNRTADMINMember(user As String) As Boolean
-        Dim jResults2
+        Dim userrole
         Dim url As String = "/libraries"
         Dim libs = RestCall(url, "GET", "")
-        Dim bol As Boolean = False
+        Dim ismember As Boolean = False
         Dim group
-        Dim alias1
+        Dim role
 
         Try
             'get the NRTADMIN view and save on variable
@@ -196,16 +196,16 @@ Partial Public Class Form1
 
             For Each [lib] In libs("data")
                 url = "/libraries/" + [lib]("id") + "/users/" + user + "/role"
-                jResults2 = RestCall(url, "Get", "")
-                If Not jResults2 Is Nothing Then
-                    url = "/libraries/" + [lib]("id") + "/roles/" + jResults2("role_alias")
-                    alias1 = RestCall(url, "Get", "")
-                    If Not alias1 Is Nothing Then
-                        alias1 = alias1("data")
+                userrole = RestCall(url, "Get", "")
+                If Not userrole Is Nothing Then
+                    url = "/libraries/" + [lib]("id") + "/roles/" + userrole("role_alias")
+                    role = RestCall(url, "Get", "")
+                    If Not role Is Nothing Then
+                        role = role("data")
                         ' Dictionary.Add throws on a database seen twice. That ends this loop
                         ' early and leaves NRTADMINView holding only the libraries read so far.
-                        NRTADMINView.Add(alias1("database"), alias1("m2_bits")("document_view"))
-                        WriteLog(bolLog, "View role settings: " + alias1("database") + "=" + alias1("m2_bits")("document_view").ToString)
+                        NRTADMINView.Add(role("database"), role("m2_bits")("document_view"))
+                        WriteLog(bolLog, "View role settings: " + role("database") + "=" + role("m2_bits")("document_view").ToString)
                     End If
                 End If
             Next
@@ -220,13 +220,13 @@ Partial Public Class Form1
         Try
             ' This starts True, so the user must be a member in every library. An empty library
             ' list yields True, and any error below yields False.
-            bol = True
+            ismember = True
             For Each library In libs("data")
                 url = "/libraries/" + library("id") + "/users/" + user + "/groups?alias=NRTADMIN"
                 group = RestCall(url, "Get", "")
                 ' A Nothing or malformed response throws here, and the catch turns it into False.
                 If group("data").length = 0 Then
-                    bol = False
+                    ismember = False
                     If chkDebug.Checked Then
                         WriteLog(True, "DEBUG: Not a member of NRTADMIN group in database " + library("id"))
                     End If
@@ -234,14 +234,14 @@ Partial Public Class Form1
                 End If
             Next
         Catch ex As Exception
-            bol = False
+            ismember = False
             Dim st As New StackTrace(ex, True)
             Dim linenumber As String = st.ToString.Substring(st.ToString.IndexOf(":line ") + 6)
             linenumber = linenumber.Replace(vbCrLf, "")
             WriteLog(bolLog, "ERROR: in IsNRTAdminMember checking NRTADMIN group membership: Line number " & linenumber & " : " & ex.Message)
             WriteExceptionLog("ERROR: in IsNRTAdminMember checking NRTADMIN group membership: Line number " & linenumber & " : " & ex.Message)
         End Try
-        Return bol
+        Return ismember
     End Function
 
     ''' <summary>
@@ -249,18 +249,18 @@ Partial Public Class Form1
     ''' Errors give False.
     ''' </summary>
     Private Function DoesUserHaveAccessToDatabase(folderdb As String) As Boolean
-        Dim bol As Boolean
+        Dim hasaccess As Boolean
 
         Dim jlibResults
         Try
-            bol = False
+            hasaccess = False
 
             Dim url As String = "/libraries"
             jlibResults = RestCall(url, "GET", "")
             For Each library In jlibResults("data")
                 ' A Nothing folderdb throws here and is caught, so the item counts as unreachable.
                 If library("id").ToString.ToLower = folderdb.ToLower() Then
-                    bol = True
+                    hasaccess = True
                     Exit For
                 End If
             Next
@@ -273,7 +273,7 @@ Partial Public Class Form1
             WriteExceptionLog("ERROR: in DoesUserHaveAccessToDatabase: Line number " & linenumber & " : " & ex.Message)
         End Try
 
-        Return bol
+        Return hasaccess
     End Function
 
 End Class
