@@ -223,7 +223,7 @@ Partial Public Class Form1
         End Try
     End Sub
     Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
-        Dim strFile As String = ""
+        Dim classesurl As String = ""
         Dim regKey As RegistryKey
         regKey = My.Computer.Registry.CurrentUser.OpenSubKey(SOFTWARE_REG_ENTRY, False)
 
@@ -273,8 +273,8 @@ Partial Public Class Form1
                 'nop
             End Try
             Try
-                strFile = customerendpoint + "/libraries/" + libraryid + "/classes?limit=250"
-                Dim obj = RestCall(strFile, "GET", "")
+                classesurl = customerendpoint + "/libraries/" + libraryid + "/classes?limit=250"
+                Dim obj = RestCall(classesurl, "GET", "")
                 cbDocClass.Items.Clear()
                 cbEmailDocClass.Items.Clear()
                 If obj IsNot Nothing Then

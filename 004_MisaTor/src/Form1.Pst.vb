@@ -563,13 +563,13 @@ Partial Public Class Form1
         ' Estimate total time based on elapsed time and progress
         If progressPercentage > 0 Then
 
-            Dim progress As Double = 100 - progressPercentage
-            Dim totalSeconds As Double
+            Dim percentleft As Double = 100 - progressPercentage
+            Dim secondsperpercent As Double
             ' Seconds per percent, times the percent still left. For example, 30 s elapsed at 25%
             ' gives 1.2 × 75 = 90 s, shown as "01:30".
-            totalSeconds = elapsedTime.TotalSeconds / progressPercentage
+            secondsperpercent = elapsedTime.TotalSeconds / progressPercentage
             Dim totalSecondsLeft As Double
-            totalSecondsLeft = totalSeconds * (progress)
+            totalSecondsLeft = secondsperpercent * (percentleft)
 
             Dim timeSpan As TimeSpan = System.TimeSpan.FromSeconds(totalSecondsLeft)
             Dim result As String

@@ -30,29 +30,29 @@ Partial Public Class Form1
             tvMyMatters.Nodes.Clear()
             tvMyMatters.ImageList = ImageList1
             Dim parentnode As TreeNode
-            Dim parentnode2 As TreeNode
-            Dim parentnode3 As TreeNode
-            Dim parentnode4 As TreeNode
+            Dim subscriptionsnode As TreeNode
+            Dim recentmattersnode As TreeNode
+            Dim myfavoritesnode As TreeNode
 
             parentnode = tvMyMatters.Nodes.Add("mymatters", "My Matters")
             parentnode.Tag = "mymatters"
             parentnode.ImageKey = "mymatters"
             parentnode.SelectedImageKey = "mymatters"
 
-            parentnode2 = tvMyMatters.Nodes.Add("subscriptions", "Subscriptions")
-            parentnode2.Tag = "subscriptions"
-            parentnode2.ImageKey = "subscriptions"
-            parentnode2.SelectedImageKey = "subscriptions"
+            subscriptionsnode = tvMyMatters.Nodes.Add("subscriptions", "Subscriptions")
+            subscriptionsnode.Tag = "subscriptions"
+            subscriptionsnode.ImageKey = "subscriptions"
+            subscriptionsnode.SelectedImageKey = "subscriptions"
 
-            parentnode3 = tvMyMatters.Nodes.Add("recentmatters", "Recent Matters")
-            parentnode3.ImageKey = "recentmatters"
-            parentnode3.Tag = "recentmatters"
-            parentnode3.SelectedImageKey = "recentmatters"
+            recentmattersnode = tvMyMatters.Nodes.Add("recentmatters", "Recent Matters")
+            recentmattersnode.ImageKey = "recentmatters"
+            recentmattersnode.Tag = "recentmatters"
+            recentmattersnode.SelectedImageKey = "recentmatters"
 
-            parentnode4 = tvMyMatters.Nodes.Add("myfavorites", "My Favorites")
-            parentnode4.ImageKey = "myfavorites"
-            parentnode4.Tag = "myfavorites"
-            parentnode4.SelectedImageKey = "myfavorites"
+            myfavoritesnode = tvMyMatters.Nodes.Add("myfavorites", "My Favorites")
+            myfavoritesnode.ImageKey = "myfavorites"
+            myfavoritesnode.Tag = "myfavorites"
+            myfavoritesnode.SelectedImageKey = "myfavorites"
 
             Dim url As String
             'My Matters
@@ -60,13 +60,13 @@ Partial Public Class Form1
             showNodes(parentnode, url, userid)
             'Subscriptions
             url = "/libraries/" & libraryid & "/users/" & userid & "/my-matters/subscriptions"
-            showNodes(parentnode2, url, userid)
+            showNodes(subscriptionsnode, url, userid)
             'Recent Matters
             url = "/libraries/" & libraryid & "/recent-workspaces" & "?limit=" + txtNonDocItemLimit.Text.ToString()
-            showNodes(parentnode3, url, userid)
+            showNodes(recentmattersnode, url, userid)
             'My Favorites
             url = "/libraries/" & libraryid & "/my-favorites/children" & "?limit=" + txtNonDocItemLimit.Text.ToString()
-            showNodes(parentnode4, url, userid)
+            showNodes(myfavoritesnode, url, userid)
         Catch ex As Exception
             Dim st As New StackTrace(ex, True)
             ' If the trace has no ":line " text, IndexOf returns -1 and the substring starts at
