@@ -74,6 +74,7 @@ Partial Public Class Form1
 
         sw.Start()
         bolProcessing = True
+        btnStopExport.Visible = True
         EnableCommands(False)
         ResetExceptions()
         TabControl1.SelectedTab = tabProgress

@@ -225,9 +225,9 @@ Partial Public Class Form1
     Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
         Dim classesurl As String = ""
         Dim regKey As RegistryKey
-        regKey = My.Computer.Registry.CurrentUser.OpenSubKey(SOFTWARE_REG_ENTRY, False)
 
         If Login() Then
+            regKey = My.Computer.Registry.CurrentUser.OpenSubKey(SOFTWARE_REG_ENTRY, False)
             If chkDebug.Checked Then WriteLog(True, "DEBUG: Logging in completed")
             Try
                 AddServerWord()

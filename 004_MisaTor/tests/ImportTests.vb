@@ -184,6 +184,10 @@ Public Class ImportTests
         Control(form, "TabControl1").SelectedTab = Control(form, "tabImportCSV")
         Control(form, "btnRunCSVImport").PerformClick()
         Assert.DoesNotContain("Number of skipped docs not imported from CSV: 2", Progress(form))
+        ' A folder import after the CSV run shows Stop again.
+        Assert.False(Control(form, "btnStopExport").Visible)
+        CallMember(form, "ImportChosen", folder.Tag, folder.Text, False, "folder", "folders", {Path.GetDirectoryName(MakeFile(Path.Combine("After", "after.txt")))})
+        Assert.True(Control(form, "btnStopExport").Visible)
         form.Close()
     End Sub
 

@@ -7,7 +7,14 @@ Public Class LoginTests
 
     <Fact>
     Public Sub WeldaVoLoginFillsTheTree()
+        ' The saved import defaults stay after Connect.
+        Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SettingsKey)
+            key.SetValue("DefaultAuthor", "jdoe")
+            key.SetValue("DefaultDocClass", "DOC")
+            key.SetValue("DefaultEmailDocClass", "EMAIL")
+        End Using
         Dim form = LoggedIn()
+        Assert.Equal("jdoe|DOC|EMAIL", Control(form, "cbAuthor").Text & "|" & Control(form, "cbDocClass").Text & "|" & Control(form, "cbEmailDocClass").Text)
         Assert.Equal(Color.Green, Control(form, "tsslServer").ForeColor)
         Assert.Contains("CONTRACT", CType(Control(form, "cbDocClass"), ComboBox).Items.Cast(Of Object).Select(Function(o) o.ToString()))
         Dim tree = TreeTexts(form)
